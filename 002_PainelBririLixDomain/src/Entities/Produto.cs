@@ -1,0 +1,5 @@
+namespace PainelBririLix.Domain.Entities;
+
+public class Produto
+{
+}

@@ -1,0 +1,11 @@
+namespace PainelBririLix.Domain.Enums;
+
+/// <summary>
+/// Servidor is zero, so an unset field defaults to it.
+/// </summary>
+public enum TipoInstalacao
+{
+    Servidor,
+
+    Workstation
+}

@@ -1,0 +1,6 @@
+namespace PainelBririLix.Application.DTOs;
+
+/// <summary>Resultado da autenticação do painel.</summary>
+public class ResultadoAutenticacao
+{
+}

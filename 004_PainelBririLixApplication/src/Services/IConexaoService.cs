@@ -1,0 +1,30 @@
+using PainelBririLix.Application.DTOs;
+
+namespace PainelBririLix.Application.Services;
+
+/// <summary>
+/// Manages connections, config.txt generation and the Portal RH INI pair.
+/// </summary>
+public interface IConexaoService
+{
+    // ─── CRUD de produtos ────────────────────────────────────
+    Task<List<ConexaoDto>> ListarAsync(CancellationToken ct = default);
+    /// <summary>
+    /// Returns an int id for the saved connection.
+    /// </summary>
+    Task<int> SalvarAsync(ConexaoDto dto, CancellationToken ct = default);
+    Task ExcluirAsync(int id, CancellationToken ct = default);
+
+    // ─── config.txt ──────────────────────────────────────────
+    Task GerarConfigTxtAsync(CancellationToken ct = default);
+
+    // ─── Portal RH (PAINELGLAN.ini) ──────────────────────────
+    (ConexaoPortalRHDto? Producao, ConexaoPortalRHDto? Treinamento) LerPortalRH();
+
+    /// <summary>
+    /// Either side may be null.
+    /// </summary>
+    void SalvarPortalRH(
+        ConexaoPortalRHDto? origem,
+        ConexaoPortalRHDto? destino);
+}

@@ -1,0 +1,29 @@
+using Microsoft.Extensions.DependencyInjection;
+using System.Windows;
+
+namespace PainelBririLix.UI.Wpf.Infrastructure;
+
+using Application = System.Windows.Application;
+
+/// <summary>
+/// Navegação entre janelas WPF — resolve novas janelas via <see cref="IServiceProvider"/>.
+/// </summary>
+public sealed class NavigationService : INavigationService
+{
+    private readonly IServiceProvider _sp;
+
+    public NavigationService(IServiceProvider sp) => _sp = sp;
+
+    public void NavigarPara<TView>() where TView : Window
+    {
+        // The new window becomes MainWindow and is shown before the old one closes, so a main
+        // window exists throughout the switch.
+        var atualViewOriginal = Application.Current.MainWindow;
+        var atualNovaView = _sp.GetRequiredService<TView>();
+
+        Application.Current.MainWindow = atualNovaView;
+        atualNovaView.Show();
+
+        atualViewOriginal?.Close();
+    }
+}
