@@ -2,7 +2,7 @@
 ''' Client account mapped to and from JSON by Newtonsoft; list and object members start as Nothing
 ''' until assigned or deserialized.
 ''' </summary>
-Public Class Cliente
+Public Class ClienteDto
     Dim _cnpjCliente, _idClienteBririlix, _razaoSocial, _email, _senha, _numeroSerie As String
     Dim _situacaoCliente As String
     ''' <summary>

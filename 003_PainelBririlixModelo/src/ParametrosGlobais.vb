@@ -31,7 +31,7 @@ Public Module ParametrosGlobais
     End Property
 
     Public Property StatusEmpresa As String
-    Public Property Cliente As Cliente
+    Public Property Cliente As ClienteDto
 
     Public Property ClienteDados As DataTable
     Public Property ConfiguracaoDados As DataTable

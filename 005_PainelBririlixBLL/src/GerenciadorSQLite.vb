@@ -22,7 +22,7 @@ Public Class GerenciadorSQLite
         Return dataTable
     End Function
 
-    Public Sub AdicionarClienteAoDataTable(cliente As Cliente, ByRef dataTable As DataTable)
+    Public Sub AdicionarClienteAoDataTable(cliente As ClienteDto, ByRef dataTable As DataTable)
 
         ' NewRow uses this table's columns, so the table must come from CriarClienteDataTable.
         ' A column name that does not match throws ArgumentException.
@@ -101,7 +101,7 @@ Public Class GerenciadorSQLite
             newRow("codigo") = .codigoProduto
             newRow("nome") = .Nome
             newRow("img") = .Icone
-            newRow("status") = .Situacao
+            newRow("status") = .SituacaoProduto
             newRow("link_download") = .LinkDownload
             newRow("link_informativo") = .LinkInformativo
             newRow("instalado") = .Instalado

@@ -74,7 +74,7 @@ Public Class PainelDAL
                 ' Using.
                 Dim produtosContratadosEntity = conexao.Query(Of ProdutoContratado)("SELECT * FROM produto_contratado", buffered:=True).ToList()
                 Dim produtosNaoContratadosEntity = conexao.Query(Of ProdutoNaoContratado)("SELECT * FROM produto_nao_contratado", buffered:=True).ToList()
-                Dim configuracao = conexao.Query(Of Configuracao)("SELECT * FROM configuracao_painel", buffered:=True).ToList()
+                Dim configuracao = conexao.Query(Of Modelo.Configuracao)("SELECT * FROM configuracao_painel", buffered:=True).ToList()
 
                 Return New ClienteDto() With {
                     .CnpjCliente = clienteEntity.CnpjCliente,
@@ -342,7 +342,7 @@ Public Class PainelDAL
         End Using
     End Sub
 
-    Public Sub AtualizarConfiguracao(config As Configuracao)
+    Public Sub AtualizarConfiguracao(config As Entity.Configuracao)
         Using conn = AbrirConexao()
             ' Same single-row rule as cliente; a NULL flag is written as 0.
             conn.Execute("DELETE FROM configuracao_painel")
@@ -657,6 +657,22 @@ New With {
             If menuKeysNaoContratados.Any() Then
                 conn.Execute("DELETE FROM aditivo_nao_contratado WHERE menu_key NOT IN @menuKeys", New With {.menuKeys = menuKeysNaoContratados})
             End If
+        End Using
+    End Sub
+    Public Function BuscaConfiguracao() As Entity.Configuracao
+        Using conn = AbrirConexao()
+            Return conn.QueryFirstOrDefault(Of Entity.Configuracao)("SELECT * FROM configuracao_painel")
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' Liga ou desliga um parâmetro do BuddyWin (vacum ou bkp) na configuração do painel.
+    ''' </summary>
+    Public Sub AtualizaParametroConfiguracao(parametro As String, ativo As Boolean)
+        Dim coluna = If(parametro, String.Empty).ToLowerInvariant()
+        If coluna <> "vacum" AndAlso coluna <> "bkp" Then Throw New ArgumentException("Parâmetro desconhecido: " & parametro, NameOf(parametro))
+        Using conn = AbrirConexao()
+            conn.Execute($"UPDATE configuracao_painel SET {coluna} = @valor", New With {.valor = If(ativo, 1, 0)})
         End Using
     End Sub
 End Class

@@ -25,7 +25,7 @@ Public Class AdicionaDataBaseForm
 
 
         ComboBoxEditTipoConexao.Properties.Items.Add(New ComboBoxItem("PostgreSQL", 0))
-        ComboBoxEditTipoConexao.Properties.Items.Add(New ComboBoxItem("Microsoft Access", "access"))
+        ComboBoxEditTipoConexao.Properties.Items.Add(New ComboBoxItem("Microsoft Access", 2))
         ComboBoxEditTipoConexao.Properties.Items.Add(New ComboBoxItem(TestarDriverANSI.RetornaDriverPostgreSQL16, 1))
 
         ' This is set before an existing connection is loaded, so the third item is the default
@@ -37,8 +37,7 @@ Public Class AdicionaDataBaseForm
         Else
             For Each item As ComboBoxItem In ComboBoxEditTipoConexao.Properties.Items
                 ' Object.Equals also compares runtime types, so a stored tipoConexao matches only
-                ' if it is the same Integer 0 or 1, or the String "access". If nothing matches,
-                ' the third item stays selected.
+                ' the same Integer value. If nothing matches, the third item stays selected.
                 If Object.Equals(item.Value, NovaConexao.tipoConexao) Then
                     ComboBoxEditTipoConexao.SelectedItem = item
                     Exit For

@@ -33,9 +33,7 @@ Public Class AdicionaDataBaseXtraForm
 
         'Adicionar o Tipo da Conexao 
         ComboBoxEditTipoConexao.Properties.Items.Add(New ComboBoxItem("PostgreSQL", 0))
-        ComboBoxEditTipoConexao.Properties.Items.Add(New ComboBoxItem("Microsoft Access", "access"))
-        ' Item values are of mixed types, so a lookup must compare with both the value and its
-        ' type.
+        ComboBoxEditTipoConexao.Properties.Items.Add(New ComboBoxItem("Microsoft Access", 2))
         ComboBoxEditTipoConexao.Properties.Items.Add(New ComboBoxItem(TestarDriverANSI.RetornaDriverPostgreSQL16(), 1))
 
         'Definir o Padrao do Tipo de Conexao

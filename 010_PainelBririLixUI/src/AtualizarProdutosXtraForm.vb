@@ -16,13 +16,13 @@ Public Class AtualizarProdutosXtraForm
     Private progressBar As ProgressBarControl
     Private WithEvents IniciarAtualizacaoSimpleButton As SimpleButton
     Private WithEvents selecionarBancoComboBoxEdit As ComboBoxEdit
-    Private WithEvents atualizacao As Atualizacao
+    Private WithEvents atualizacao As Global.PainelBririlix.BLL.Atualizacao
     Sub New(ByVal produtos As List(Of Produto), ByVal empresa As String)
         ' This call is required by the designer.
         InitializeComponent()
         ' Add any initialization after the InitializeComponent() call.
         Me.produtos = produtos
-        atualizacao = New Atualizacao()
+        atualizacao = New Global.PainelBririlix.BLL.Atualizacao()
         AddHandler atualizacao.ProgressoAtualizado, AddressOf produtoService_ProgressoAtualizado
 
         FlowLayoutPanel1.AutoScroll = True
@@ -284,7 +284,7 @@ Public Class AtualizarProdutosXtraForm
         End If
 
         Dim bllGravaParametros As GravaParametrosBuddyWin = New GravaParametrosBuddyWin()
-        Dim configuracao As Configuracao = bllGravaParametros.BuscaParametrosBuddyWin
+        Dim configuracao As Global.PainelBririlix.Modelo.Entity.Configuracao = bllGravaParametros.BuscaParametrosBuddyWin
         ' Setting these raises CheckedChanged, which saves the loaded values again.
         Me.VacumCheckEdit.Checked = configuracao?.Vacum
         Me.BackupCheckEdit.Checked = configuracao?.Bkp

@@ -68,7 +68,6 @@ Partial Class ConexaoDataBaseXtraForm
         '
         'RemoverSimpleButton
         '
-        Me.RemoverSimpleButton.DialogResult = System.Windows.Forms.DialogResult.Cancel
         Me.RemoverSimpleButton.ImageOptions.Image = CType(resources.GetObject("RemoverSimpleButton.ImageOptions.Image"), System.Drawing.Image)
         Me.RemoverSimpleButton.ImageOptions.Location = DevExpress.XtraEditors.ImageLocation.TopCenter
         Me.RemoverSimpleButton.Location = New System.Drawing.Point(711, 228)

@@ -49,7 +49,7 @@ Public Class ConexaoDataBaseXtraForm
         ' from the selected row.
         Dim colId As New GridColumn With {
             .Caption = "ID",
-            .FieldName = "id",
+            .FieldName = "Id",
             .Visible = False
         }
         GridView1.Columns.Add(colId)
@@ -126,7 +126,7 @@ Public Class ConexaoDataBaseXtraForm
         ' GD-PORTALRH product.
         SimpleButtonaAdiconaPortalRH.Visible = False
 
-        If _appContext.Cliente.ProdutosContratados.Any(Function(p) p.codigoProduto = "GD-PORTALRH" And p.SituacaoProduto = "ATIVO" And p.Instalado = True) Then
+        If _appContext.Cliente.ProdutosContratados.Any(Function(p) p.codigoProduto = "GD-PORTALRH" And p.SituacaoProduto = "ATIVO" And p.Instalado <> 0) Then
             SimpleButtonaAdiconaPortalRH.Visible = True
         End If
 

@@ -17,4 +17,5 @@ public interface IBririLixApiClient
     Task<ApiResponse> ConsultarMaquinaAsync(string jsonPayload, CancellationToken ct = default);
     Task<ApiResponse> ValidarSerialAcessoAsync(string jsonPayload, CancellationToken ct = default);
     Task<ApiResponse> AtivarWorkstationServidorAsync(string jsonPayload, CancellationToken ct = default);
+    Task<ApiResponse> ResetarSenhaAsync(string jsonPayload, CancellationToken ct = default);
 }

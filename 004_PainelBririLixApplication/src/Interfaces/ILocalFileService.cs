@@ -14,7 +14,7 @@ public interface ILocalFileService
     /// <summary>
     /// Verifica se um banco de dados é válido.
     /// </summary>
-    (bool valido, string erro) VerificarBancoDados();
+    (bool ExisteBanco, string CaminhoEncontrado) VerificarBancoDados();
     
     /// <summary>
     /// Verifica se um produto está instalado no diretório.

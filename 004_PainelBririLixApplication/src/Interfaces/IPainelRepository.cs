@@ -58,9 +58,9 @@ public interface IPainelRepository
     /// </summary>
     Task<bool> ProdutoEstaInstaladoAsync(string nomeProduto, CancellationToken ct = default);
     /// <summary>
-    /// Returns both the status text and a blocked flag in a single call.
+    /// Returns both the status text and the installed flag in a single call.
     /// </summary>
-    Task<(string statusProduto, bool produtoBloqueado)> ObterStatusProdutoAsync(string nomeProduto, CancellationToken ct = default);
+    Task<(string Status, bool Instalado)> ObterStatusProdutoAsync(string nomeProduto, CancellationToken ct = default);
     /// <summary>
     /// TabelaProduto selects which product table the write targets.
     /// </summary>
@@ -164,7 +164,7 @@ public interface IPainelRepository
     Task SalvarWorkstationProdutoAsync(int workstationId, string nomeProduto, string serial, CancellationToken ct = default);
     
     // ─── Credenciais de login ───────────────────────────────────
-    Task<(string email, string senhaCriptografada)?> ObterCredenciaisLoginAsync(CancellationToken ct = default);
+    Task<(string Email, string SenhaCriptografada)?> ObterCredenciaisLoginAsync(CancellationToken ct = default);
     /// <summary>
     /// The password parameter is named as already encrypted, so the caller encrypts before saving.
     /// </summary>

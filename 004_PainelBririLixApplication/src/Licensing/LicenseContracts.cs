@@ -121,27 +121,27 @@ public sealed class LicenseResult
     public static LicenseResult Abrir() => new()
     {
         Autorizado = true,
-        Resultado = TipoResultadoLicenca.Liberado
+        Resultado = TipoResultadoLicenca.Abrir
     };
 
     public static LicenseResult Bloquear(string mensagem) => new()
     {
         Autorizado = false,
-        Resultado = TipoResultadoLicenca.Bloqueado,
+        Resultado = TipoResultadoLicenca.Bloquear,
         Mensagem = mensagem
     };
 
     public static LicenseResult AguardarLiberacao(string mensagem) => new()
     {
         Autorizado = false,
-        Resultado = TipoResultadoLicenca.PendenteAprovacao,
+        Resultado = TipoResultadoLicenca.AguardarLiberacao,
         Mensagem = mensagem
     };
 
     public static LicenseResult Reativar(string mensagem) => new()
     {
         Autorizado = false,
-        Resultado = TipoResultadoLicenca.Inativo,
+        Resultado = TipoResultadoLicenca.Reativar,
         Mensagem = mensagem
     };
 }

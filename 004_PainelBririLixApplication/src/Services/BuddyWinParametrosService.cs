@@ -1,6 +1,5 @@
 using Microsoft.Extensions.Logging;
 using PainelBririLix.Application.Repositories;
-using PainelBririLix.Application.Services.Interfaces;
 using PainelBririLix.Domain.Entities;
 using PainelBririLix.Domain.Enums;
 

@@ -17,7 +17,7 @@ public interface IAtualizacaoService
     Task<bool> HaConexoesConfiguradasAsync(CancellationToken ct = default);
 
     // ─── Download ────────────────────────────────────────────
-    Task<(string arquivoDestino, string caminhoInstalacao)> ResolverUrlDownloadAsync(
+    Task<(string Url, string DiretorioExtracao)> ResolverUrlDownloadAsync(
         string nomeProduto, string? caminhoInstalacao, CancellationToken ct = default);
 
     /// <summary>

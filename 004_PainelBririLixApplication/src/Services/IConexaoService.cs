@@ -19,7 +19,7 @@ public interface IConexaoService
     Task GerarConfigTxtAsync(CancellationToken ct = default);
 
     // ─── Portal RH (PAINELGLAN.ini) ──────────────────────────
-    (ConexaoPortalRHDto? Producao, ConexaoPortalRHDto? Treinamento) LerPortalRH();
+    (ConexaoPortalRHDto Origem, ConexaoPortalRHDto Destino) LerPortalRH();
 
     /// <summary>
     /// Either side may be null.

@@ -111,7 +111,7 @@ public sealed partial class LicenseService : ILicenseService
         // A missing local record, or any Tipo other than "workstation", is treated as Server.
         var tipo = string.Equals(registro?.Tipo, "workstation", StringComparison.OrdinalIgnoreCase)
             ? TipoInstalacao.Workstation
-            : TipoInstalacao.Server;
+            : TipoInstalacao.Servidor;
 
         var cnpj = await _painel.ObterCnpjClienteAsync(ct) ?? string.Empty;
         // Reactivation needs a CNPJ from a previous login; without one no API call is made.
@@ -217,7 +217,7 @@ public sealed partial class LicenseService : ILicenseService
         await _repository.SaveMachineAsync(new MachineRecord
         {
             Fingerprint        = fingerprint,
-            Tipo               = TipoStr(tipo),
+            Tipo               = tipo == TipoInstalacao.Servidor ? "servidor" : "workstation",
             PlacaMaeId         = hw.PlacaMaeId,
             BiosSerial         = hw.BiosSerial,
             SystemUUID         = hw.SystemUUID,
@@ -281,7 +281,7 @@ public sealed partial class LicenseService : ILicenseService
     }
 
     private static string TipoStr(TipoInstalacao tipo)
-        => tipo == TipoInstalacao.Server ? "SERVER" : "WORKSTATION";
+        => tipo == TipoInstalacao.Servidor ? "SERVER" : "WORKSTATION";
 
     private static string MascararSerial(string serial)
     {

@@ -75,17 +75,17 @@ public sealed class SincronizacaoService : ISincronizacaoService
         await _repo.AtualizarClienteAsync(cliente, ct);
 
         // Each list is written to its own table and removed from the opposite one, so a product
-        // moves between EmUso and NaoUso when its contract changes.
-        await SincronizarProdutosAsync(cliente.ProdutosContratados, TabelaProduto.EmUso, TabelaProduto.NaoUso, ct);
-        await SincronizarProdutosAsync(cliente.ProdutosNaoContratados, TabelaProduto.NaoUso, TabelaProduto.EmUso, ct);
+        // moves between the contracted and not-contracted tables when its contract changes.
+        await SincronizarProdutosAsync(cliente.ProdutosContratados, TabelaProduto.ProdutoContratado, TabelaProduto.ProdutoNaoContratado, ct);
+        await SincronizarProdutosAsync(cliente.ProdutosNaoContratados, TabelaProduto.ProdutoNaoContratado, TabelaProduto.ProdutoContratado, ct);
 
         // Remove aditivos duplicados antes do upsert
         await _repo.RemoverAditivosDuplicadosAsync(ct);
 
         // Add-ons are matched by MenuKey and CodigoProduto, but removed from the opposite table by
         // MenuKey and product name.
-        await SincronizarAditivosAsync(cliente.AditivosContratados, TabelaAditivo.EmUso, TabelaAditivo.NaoUso, ct);
-        await SincronizarAditivosAsync(cliente.AditivosNaoContratados, TabelaAditivo.NaoUso, TabelaAditivo.EmUso, ct);
+        await SincronizarAditivosAsync(cliente.AditivosContratados, TabelaAditivo.AditivoContratado, TabelaAditivo.AditivoNaoContratado, ct);
+        await SincronizarAditivosAsync(cliente.AditivosNaoContratados, TabelaAditivo.AditivoNaoContratado, TabelaAditivo.AditivoContratado, ct);
 
         await AtualizarConfiguracaoAsync(cliente, preservarUltimoAcesso, ct);
         await AtualizarVersaoPainelAsync(cliente, ct);

@@ -117,15 +117,15 @@ public sealed class PainelRepository : IPainelRepository
     /// </summary>
     private static string TabelaNome(TabelaProduto t) => t switch
     {
-        TabelaProduto.Contratado    => "produto_contratado",
-        TabelaProduto.NaoContratado => "produto_nao_contratado",
+        TabelaProduto.ProdutoContratado    => "produto_contratado",
+        TabelaProduto.ProdutoNaoContratado => "produto_nao_contratado",
         _                          => throw new ArgumentOutOfRangeException(nameof(t))
     };
 
     private static string TabelaNome(TabelaAditivo t) => t switch
     {
-        TabelaAditivo.Contratado    => "aditivo_contratado",
-        TabelaAditivo.NaoContratado => "aditivo_nao_contratado",
+        TabelaAditivo.AditivoContratado    => "aditivo_contratado",
+        TabelaAditivo.AditivoNaoContratado => "aditivo_nao_contratado",
         _                          => throw new ArgumentOutOfRangeException(nameof(t))
     };
 
@@ -242,6 +242,7 @@ public sealed class PainelRepository : IPainelRepository
                 Email                 = row.Email ?? string.Empty,
                 Senha                 = row.Senha ?? string.Empty,
                 NumeroSerie           = row.NumeroSerie ?? string.Empty,
+                CaminhoLogo           = row.Logo ?? string.Empty,
                 ProdutosContratados   = contratados.Select(MapProdutoContratado).ToList(),
                 ProdutosNaoContratados = naoContratados.Select(MapProdutoNaoContratado).ToList(),
                 Configuracao          = config.Select(MapConfiguracao).ToList()
@@ -454,7 +455,7 @@ public sealed class PainelRepository : IPainelRepository
         using var conn = _db.CreateConnection();
         // Only the contracted table has the install-path and logo-path columns, so each table gets
         // its own column list.
-        var sql = tabela == TabelaProduto.Contratado
+        var sql = tabela == TabelaProduto.ProdutoContratado
             ? $"INSERT INTO {TabelaNome(tabela)} (codigo, nome, logo, status, link_download, link_informativo, quantidade_empresas, mes_cancelamento, mostrar_painel, situacao_contrato, caminho_instalacao, caminho_logo) VALUES (@Codigo, @Nome, @Logo, @Status, @LinkDownload, @LinkInformativo, @QuantidadeEmpresas, @MesCancelamento, @MostrarPainel, @SituacaoContrato, @CaminhoInstalacao, @CaminhoLogo)"
             : $"INSERT INTO {TabelaNome(tabela)} (codigo, nome, logo, status, link_download, link_informativo, quantidade_empresas, mes_cancelamento, mostrar_painel, situacao_contrato) VALUES (@Codigo, @Nome, @Logo, @Status, @LinkDownload, @LinkInformativo, @QuantidadeEmpresas, @MesCancelamento, @MostrarPainel, @SituacaoContrato)";
         await conn.ExecuteAsync(new CommandDefinition(sql, ParamsProduto(p), cancellationToken: ct));
@@ -463,7 +464,7 @@ public sealed class PainelRepository : IPainelRepository
     public async Task AtualizarProdutoAsync(ProdutoDto p, TabelaProduto tabela, CancellationToken ct = default)
     {
         using var conn = _db.CreateConnection();
-        var sql = tabela == TabelaProduto.Contratado
+        var sql = tabela == TabelaProduto.ProdutoContratado
             ? $"UPDATE {TabelaNome(tabela)} SET nome = @Nome, logo = @Logo, status = @Status, link_download = @LinkDownload, link_informativo = @LinkInformativo, quantidade_empresas = @QuantidadeEmpresas, mes_cancelamento = @MesCancelamento, mostrar_painel = @MostrarPainel, situacao_contrato = @SituacaoContrato, caminho_instalacao = @CaminhoInstalacao, caminho_logo = @CaminhoLogo WHERE codigo = @Codigo"
             : $"UPDATE {TabelaNome(tabela)} SET nome = @Nome, logo = @Logo, status = @Status, link_download = @LinkDownload, link_informativo = @LinkInformativo, quantidade_empresas = @QuantidadeEmpresas, mes_cancelamento = @MesCancelamento, mostrar_painel = @MostrarPainel, situacao_contrato = @SituacaoContrato WHERE codigo = @Codigo";
         await conn.ExecuteAsync(new CommandDefinition(sql, ParamsProduto(p), cancellationToken: ct));
@@ -586,7 +587,7 @@ public sealed class PainelRepository : IPainelRepository
         await conn.ExecuteAsync(new CommandDefinition(
             $"INSERT INTO {TabelaNome(tabela)} (nome_aditivo, produto, menu_key, situacao, codigo_produto) " +
             "VALUES (@NomeAditivo, @Produto, @MenuKey, @Situacao, @CodigoProduto)",
-            new { nomeAditivo, produto, menuKey, situacao, codigoProduto }, cancellationToken: ct));
+            new { NomeAditivo = nomeAditivo, Produto = produto, MenuKey = menuKey, Situacao = situacao, CodigoProduto = codigoProduto }, cancellationToken: ct));
     }
 
     public async Task RemoverAditivoAsync(string menuKey, string produto, TabelaAditivo tabela, CancellationToken ct = default)
@@ -1050,7 +1051,8 @@ public sealed class PainelRepository : IPainelRepository
         MostrarPainel      = (p.MostrarPainel ?? 0) != 0,
         SituacaoContrato   = p.SituacaoContrato ?? string.Empty,
         CaminhoInstalacao  = p.CaminhoInstalacao ?? string.Empty,
-        CaminhoLogo        = p.CaminhoLogo ?? string.Empty
+        CaminhoLogo        = p.CaminhoLogo ?? string.Empty,
+        SerialKey          = p.SerialKey ?? string.Empty
     };
 
     private static ProdutoDto MapProdutoNaoContratado(ProdutoNaoContratadoRow p) => new()

@@ -76,9 +76,9 @@ namespace PainelBririLix.Infrastructure.Services
                 await fs.WriteAsync(buffer.AsMemory(0, bytesLidos), ct);
                 lido += bytesLidos;
                 var pct = totalBytes > 0 ? (int)(lido * 100 / totalBytes) : Math.Min((int)(lido / (200 * 1024)), 99);
-                progresso.Report(Math.Min(pct, 99));
+                progresso?.Report(Math.Min(pct, 99));
             }
-            progresso.Report(100);
+            progresso?.Report(100);
         }
 
         public void FecharProcessosBuddyWin(IEnumerable<string> nomesExe, string diretorioBuddyWin)

@@ -530,9 +530,9 @@ public static class ApplicationHost
         painel.LiberarExibicao();
     }
 
-    private static PainelWindow CriarPainelWindow(IServiceProvider sp, Application app)
+    private static PainelPrincipalView CriarPainelWindow(IServiceProvider sp, Application app)
     {
-        var painelWindow = sp.GetRequiredService<PainelWindow>();
+        var painelWindow = sp.GetRequiredService<PainelPrincipalView>();
 
         return painelWindow;
     }

@@ -16,7 +16,7 @@ public static class UIServiceExtensions
     {
         // LoginViewModel is built by hand from services resolved out of the requesting provider.
         // Every registration here is transient, so each resolution creates a new instance,
-        // including PainelWindow.
+        // including PainelPrincipalView.
         services.AddTransient<LoginViewModel>(sp =>
         {
             var sessao = sp.GetRequiredService<SessaoUsuario>();
@@ -31,7 +31,7 @@ public static class UIServiceExtensions
         services.AddTransient<AvisosViewModel>();
         services.AddTransient<PainelPrincipalViewModel>();
 
-        services.AddTransient<PainelWindow>();
+        services.AddTransient<PainelPrincipalView>();
         return services;
     }
 }

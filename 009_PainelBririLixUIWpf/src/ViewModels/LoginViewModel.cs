@@ -88,8 +88,8 @@ public sealed partial class LoginViewModel : ObservableObject
         // Null means nothing was remembered, and the fields keep their current values.
         if (credenciais is null) return;
 
-        Email = credenciais.Value.Email;
-        Senha = credenciais.Value.Senha;
+        Email = credenciais.Value.login ?? string.Empty;
+        Senha = credenciais.Value.senha ?? string.Empty;
         LembrarSenha = true;
     }
 

@@ -1,0 +1,52 @@
+Imports Dapper
+Imports PainelBririlix.Modelo
+
+''' <summary>
+''' Grava, lista e exclui as conexões de banco de dados do cliente (tabela conexao).
+''' </summary>
+Public Class ConexaoDAL
+    Private ReadOnly _dbManager As DbManager
+
+    Public Sub New(dbManager As DbManager)
+        If dbManager Is Nothing Then Throw New ArgumentNullException(NameOf(dbManager))
+        Me._dbManager = dbManager
+    End Sub
+
+    Public Sub New()
+        Me._dbManager = Nothing
+    End Sub
+
+    Private Function AbrirConexao() As System.Data.SQLite.SQLiteConnection
+        Dim manager = If(_dbManager, New DbManager())
+        Return manager.AbreConexaoComBanco()
+    End Function
+
+    Public Function BuscaConexao() As List(Of ModeloConexao)
+        Using conn = AbrirConexao()
+            Dim linhas = conn.Query(Of Entity.ConexaoAtualizacao)("SELECT * FROM conexao ORDER BY id").ToList()
+            Return linhas.Select(Function(c) New ModeloConexao With {
+                .Id = c.Id,
+                .tipoConexao = c.TipoConexao,
+                .descricao = c.Descricao,
+                .servidor = c.Servidor,
+                .dadosConexao = New List(Of Dadosconexao) From {
+                    New Dadosconexao With {.id = c.Id, .porta = c.Porta, .usuario = c.Usuario, .senha = c.Senha, .bancoDados = c.BancoDados}
+                }
+            }).ToList()
+        End Using
+    End Function
+
+    Public Sub GravaConexao(conexao As ModeloConexao)
+        Using conn = AbrirConexao()
+            conn.Execute("INSERT INTO conexao (tipo_conexao, descricao, servidor, porta, usuario, senha, banco_dados) VALUES (@TipoConexao, @Descricao, @Servidor, @Porta, @Usuario, @Senha, @BancoDados)",
+                         New With {.TipoConexao = conexao.tipoConexao, .Descricao = conexao.descricao, .Servidor = conexao.servidor,
+                                   .Porta = conexao.porta, .Usuario = conexao.usuario, .Senha = conexao.senha, .BancoDados = conexao.bancoDados})
+        End Using
+    End Sub
+
+    Public Sub ExcluiConexao(id As Integer)
+        Using conn = AbrirConexao()
+            conn.Execute("DELETE FROM conexao WHERE id = @id", New With {.id = id})
+        End Using
+    End Sub
+End Class

@@ -1,0 +1,10 @@
+namespace PainelBririLix.Infrastructure.Local
+{
+    /// <summary>
+    /// Acesso ao sistema de arquivos usado por LocalFileService.
+    /// </summary>
+    public interface IArquivoSistema
+    {
+        bool Existe(string caminho);
+    }
+}
