@@ -50,7 +50,7 @@ Public Class ClienteAPI
                 End Using
             End Using
         Catch ex As Exception
-            Return (False.ToString(), MensagemServidorNaoEncontrado & ex.ToString())
+            Return (False.ToString(), MensagemServidorNaoEncontrado)
         End Try
     End Function
 End Class

@@ -1,6 +1,6 @@
 // Stand-in for DevExpress.Xpf.Editors (DevExpress WPF, not served by any registry): TextEdit and
-// PasswordBoxEdit with the Text/Password/EditValue members and the EditValueChanged event the panel
-// uses, built on WPF's TextBox and PasswordBox.
+// PasswordBoxEdit with the Text/Password members and the EditValueChanged event the panel uses,
+// built on WPF's TextBox and PasswordBox.
 using System.Windows;
 using System.Windows.Controls;
 
@@ -20,18 +20,12 @@ public class EditValueChangedEventArgs : RoutedEventArgs
 
 public delegate void EditValueChangedEventHandler(object sender, EditValueChangedEventArgs e);
 
-/// <summary>Single-line text editor: a WPF <see cref="TextBox"/> whose EditValue is its text.</summary>
+/// <summary>Single-line text editor: a WPF <see cref="TextBox"/>; every text change is an edit-value change.</summary>
 public class TextEdit : TextBox
 {
     private string _anterior = string.Empty;
 
     public event EditValueChangedEventHandler? EditValueChanged;
-
-    public object? EditValue
-    {
-        get => Text;
-        set => Text = value?.ToString() ?? string.Empty;
-    }
 
     protected override void OnTextChanged(TextChangedEventArgs e)
     {
@@ -44,7 +38,7 @@ public class TextEdit : TextBox
 
 /// <summary>
 /// Password editor. WPF's PasswordBox is sealed, so this control hosts one and exposes its
-/// Password as Password and EditValue.
+/// Password.
 /// </summary>
 public class PasswordBoxEdit : ContentControl
 {
@@ -70,12 +64,4 @@ public class PasswordBoxEdit : ContentControl
         get => _caixa.Password;
         set => _caixa.Password = value ?? string.Empty;
     }
-
-    public object? EditValue
-    {
-        get => Password;
-        set => Password = value?.ToString() ?? string.Empty;
-    }
-
-    public new bool Focus() => _caixa.Focus();
 }
