@@ -308,6 +308,9 @@ Public Class AtualizarProdutosXtraForm
             End If
             If produto.CheckBox.Checked Then
                 produto.CheckBox.Checked = False
+                ' Unchecking runs bloqueiaIniciarAtualizacao, which would enable the button again while
+                ' other products are still checked.
+                Me.IniciarAtualizacaoSimpleButton.Enabled = False
                 Try
                     Await atualizacao.DownloadEAtualizarProgresso(produto)
                 Catch ex As Exception

@@ -63,12 +63,6 @@ namespace DevExpress.XtraGrid
         /// <summary>The rows of the DataSource, in order.</summary>
         internal IList Linhas => _dataSource as IList ?? (_dataSource as IEnumerable)?.Cast<object>().ToList() ?? (IList)new List<object>();
 
-        public override void Refresh()
-        {
-            _mainView?.Preencher();
-            base.Refresh();
-        }
-
         public void BeginInit() { }
         public void EndInit() { }
     }

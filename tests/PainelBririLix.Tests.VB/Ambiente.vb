@@ -1,5 +1,6 @@
 Imports System.Configuration
 Imports System.IO
+Imports System.Reflection
 Imports System.Data.SQLite
 Imports Dapper
 Imports Newtonsoft.Json.Linq
@@ -9,7 +10,7 @@ Imports Xunit
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' Ambiente comum: a entrada do RegOcx no registro, o stand-in da API no endereço do App.config
+''' Ambiente comum: a entrada do RegOcx no registro, o stand-in da API numa porta livre
 ''' (com as contas dele e mais um cliente ativo de contrato bloqueado) e um coff.dat novo por
 ''' teste, feito do esquema compartilhado.
 ''' </summary>
@@ -30,11 +31,17 @@ Public Class Ambiente
         contas.Add(contratoBloqueado)
         File.WriteAllText(_contas, contas.ToString())
 
-        ' O Mono lê o appSettings uma vez, antes dos testes: o stand-in sobe no endereço que o App.config dá.
-        Dim url = ConfigurationManager.AppSettings("UrlApiBririLix")
+        Dim escuta As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        escuta.Start()
+        Dim url = $"http://127.0.0.1:{CType(escuta.LocalEndpoint, Net.IPEndPoint).Port}"
+        escuta.Stop()
         Dim configuracao = New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory).Parent.Name
         Dim dll = Path.Combine(Raiz, "stubs", "ApiBririLix", "bin", configuracao, "net10.0", "ApiBririLix.dll")
         _api = Process.Start(New ProcessStartInfo("dotnet", $"""{dll}"" --urls {url} --Contas ""{_contas}""") With {.UseShellExecute = False})
+        ' O Mono lê o appSettings uma vez e não o relê: o endereço vai para a configuração que ele guarda.
+        Dim sistema = GetType(ConfigurationManager).GetField("configSystem", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
+        Dim config = CType(sistema.GetType().GetProperty("Configuration", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(sistema), Configuration)
+        config.AppSettings.Settings("UrlApiBririLix").Value = url
         Using http As New Net.Http.HttpClient()
             For tentativa = 1 To 120
                 Try

@@ -48,7 +48,9 @@ Public Class FormulariosTests
 
     ''' <summary>Clica o botão de nome ou texto dado.</summary>
     Private Shared Sub Clicar(raiz As Control, botao As String)
-        Controles(raiz).OfType(Of Button)().First(Function(b) b.Name = botao OrElse b.Text.Replace("&", "") = botao).PerformClick()
+        Dim alvo = Controles(raiz).OfType(Of Button)().First(Function(b) b.Name = botao OrElse b.Text.Replace("&", "") = botao)
+        alvo.Focus()
+        alvo.PerformClick()
     End Sub
 
     Private Shared Sub Preencher(raiz As Control, ParamArray campos As String())
@@ -93,8 +95,8 @@ Public Class FormulariosTests
     End Sub
 
     ''' <summary>
-    ''' Enquanto existir, passa a <c>resposta</c> cada janela modal que se abrir (uma vez cada) e
-    ''' guarda o texto de cada GDMessageBox.
+    ''' Enquanto existir, passa a <c>resposta</c> cada janela modal do tipo dado que se abrir (uma
+    ''' vez cada) e guarda o texto de cada GDMessageBox.
     ''' </summary>
     Private NotInheritable Class Modais
         Implements IDisposable
@@ -102,9 +104,10 @@ Public Class FormulariosTests
         Private ReadOnly _vistas As New HashSet(Of Form)
         Public ReadOnly Mensagens As New List(Of String)
 
-        Public Sub New(resposta As Action(Of Form))
+        Public Sub New(resposta As Action(Of Form), Optional tipo As Type = Nothing)
+            tipo = If(tipo, GetType(GDMessageBox))
             AddHandler _timer.Tick, Sub()
-                                        For Each form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal AndAlso f.Visible AndAlso _vistas.Add(f)).ToList()
+                                        For Each form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal AndAlso f.Visible AndAlso tipo.IsInstanceOfType(f) AndAlso _vistas.Add(f)).ToList()
                                             If TypeOf form Is GDMessageBox Then Mensagens.Add(String.Join("", form.Controls.OfType(Of Label)().Select(Function(l) l.Text)))
                                             resposta(form)
                                         Next
@@ -198,7 +201,7 @@ Public Class FormulariosTests
             Assert.True(form.Visible)
 
             Clicar(form, "Atualizar agora")
-            Esperar(Function() File.Exists(registro))
+            Esperar(Function() File.Exists(registro) AndAlso File.ReadAllText(registro).Contains("config_agente="))
             Assert.Contains("argumentos=--versao 2.1.0 --url http://localhost:3001/downloads/PainelBririLix.zip --tipo OBRIGATORIA --uuid u-1", File.ReadAllText(registro))
             Assert.False(form.Visible)
         End Using
@@ -226,7 +229,7 @@ Public Class FormulariosTests
             Dim linhas = Function() grade.Rows.Cast(Of DataGridViewRow)().Select(Function(r) $"{r.Cells("descricao").Value}:{r.Cells("bancoDados").Value}").ToList()
             Dim selecionar = Sub(descricao As String)
                                  grade.ClearSelection()
-                                 grade.Rows.Cast(Of DataGridViewRow)().First(Function(r) r.Cells("descricao").Value.Equals(descricao)).Selected = True
+                                 grade.CurrentCell = grade.Rows.Cast(Of DataGridViewRow)().First(Function(r) r.Cells("descricao").Value.Equals(descricao)).Cells("descricao")
                              End Sub
             Assert.Equal({"Matriz:contabil", "Filial:filial", "Portal-RH:folha"}, linhas())
             Assert.Equal("*******", grade.Rows(0).Cells("senha").Value)
@@ -239,7 +242,7 @@ Public Class FormulariosTests
                                  Assert.Equal("filial", Campo(Of ComboBoxEdit)(f, "BancoDadosComboBoxEdit").Text)
                                  Preencher(f, "DescricaoTextEdit", "Filial Sul")
                                  Clicar(f, "okSimpleButton")
-                             End Sub)
+                             End Sub, GetType(AdicionaDataBaseXtraForm))
                 Clicar(form, "SimpleButton1")
             End Using
             Assert.Equal({"Matriz:contabil", "Filial Sul:filial", "Portal-RH:folha"}, linhas())

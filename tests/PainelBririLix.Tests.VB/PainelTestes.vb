@@ -54,6 +54,7 @@ Public Class PainelTestes
 
     <Fact>
     Public Sub LoginRecusadoMostraOErroEAceitoAbreOPainelComOsProdutos()
+        Dim paineis = Application.OpenForms.OfType(Of PainelBririLixModernXtraForm)().Count()
         Dim login As New LoginXtraForm(IdProcessador, IdPlacaMae)
         login.Show()
         login.EmailTextEdit.Text = Email
@@ -62,7 +63,7 @@ Public Class PainelTestes
 
         Assert.True(login.FalhaDeAcessoLabelControl.Visible)
         Assert.Equal("Usuário ou senha inválidos.", login.FalhaDeAcessoLabelControl.Text)
-        Assert.Empty(Application.OpenForms.OfType(Of PainelBririLixModernXtraForm)())
+        Assert.Equal(paineis, Application.OpenForms.OfType(Of PainelBririLixModernXtraForm)().Count())
 
         Dim painel = Entrar(login)
         Assert.Equal({"Escrita Fiscal" & Environment.NewLine & "Situação: ATIVO", "Portal RH" & Environment.NewLine & "Situação: ATIVO"},
@@ -104,11 +105,12 @@ Public Class PainelTestes
     ''' Entra com a conta do stand-in pelo formulário de login e devolve o painel que ele abre.
     ''' </summary>
     Private Shared Function Entrar(login As LoginXtraForm) As PainelBririLixModernXtraForm
+        Dim abertos = Application.OpenForms.OfType(Of PainelBririLixModernXtraForm)().ToList()
         login.Show()
         login.EmailTextEdit.Text = Email
         login.SenhaTextEdit.Text = Senha
         login.EnviarSimpleButton.PerformClick()
-        Return Application.OpenForms.OfType(Of PainelBririLixModernXtraForm)().Single()
+        Return Application.OpenForms.OfType(Of PainelBririLixModernXtraForm)().Except(abertos).Single()
     End Function
 
     Private Shared Function Cartao(painel As PainelBririLixModernXtraForm, nome As String) As SimpleButton
