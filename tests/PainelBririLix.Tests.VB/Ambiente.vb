@@ -18,6 +18,7 @@ Public Class Ambiente
     Implements IDisposable
 
     Public Shared ReadOnly Raiz As String = AcharRaiz()
+    Private Shared ReadOnly _pastaBancos As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), $"painel-testes-{Guid.NewGuid():N}")).FullName
     Private ReadOnly _api As Process
     Private ReadOnly _contas As String = Path.GetTempFileName()
 
@@ -67,7 +68,7 @@ Public Class Ambiente
     ''' contexto para ele, sem cliente nem workstation.
     ''' </summary>
     Public Shared Function NovoBanco(Optional caminho As String = Nothing) As String
-        caminho = If(caminho, Path.Combine(Path.GetTempPath(), $"coff-{Guid.NewGuid():N}.dat"))
+        caminho = If(caminho, Path.Combine(_pastaBancos, $"coff-{Guid.NewGuid():N}.dat"))
         If File.Exists(caminho) Then File.Delete(caminho)
         Using conn As New SQLiteConnection($"Data Source={caminho};Version=3;")
             conn.Open()
@@ -91,6 +92,7 @@ Public Class Ambiente
     Public Sub Dispose() Implements IDisposable.Dispose
         If Not _api.HasExited Then _api.Kill()
         File.Delete(_contas)
+        Directory.Delete(_pastaBancos, True)
     End Sub
 End Class
 
