@@ -21,9 +21,10 @@ Module EstiloFormulario
         form.StartPosition = FormStartPosition.CenterScreen
 
         ' Only controls present at call time move down by HDR. Controls added later must
-        ' offset themselves.
+        ' offset themselves. Controls anchored only to the bottom already move down with the
+        ' client height below.
         For Each ctrl As Control In form.Controls
-            ctrl.Top += EstiloFormulario.HDR
+            If (ctrl.Anchor And AnchorStyles.Top) = AnchorStyles.Top Then ctrl.Top += EstiloFormulario.HDR
         Next
         ' The client height grows by HDR so the content keeps its height under the header,
         ' e.g. 228 becomes 280.

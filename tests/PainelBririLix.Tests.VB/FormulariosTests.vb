@@ -345,6 +345,7 @@ Public Class FormulariosTests
             Assert.False(iniciar.Enabled)
             Controles(form).OfType(Of ComboBoxEdit)().Single().SelectedIndex = 0
             Assert.True(iniciar.Enabled)
+            Assert.All({"VacumCheckEdit", "BackupCheckEdit"}, Sub(n) Assert.True(form.ClientRectangle.Contains(Campo(Of CheckEdit)(form, n).Bounds)))
             Campo(Of CheckEdit)(form, "VacumCheckEdit").Checked = True
 
             iniciar.PerformClick()
