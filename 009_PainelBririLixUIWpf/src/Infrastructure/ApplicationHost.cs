@@ -131,7 +131,7 @@ public static class ApplicationHost
 
         // Only the server may try a new serial. If reactivation succeeds, startup continues as
         // with a valid licence; otherwise both modes exit with code 1.
-        if (licenseResult.Resultado == TipoResultadoLicenca.LicencaBloqueada)
+        if (licenseResult.Resultado == TipoResultadoLicenca.Bloquear)
         {
             Log.Warning("[LICENSE] Acesso bloqueado: {Mensagem}", licenseResult.Mensagem);
 
@@ -158,7 +158,7 @@ public static class ApplicationHost
 
         // Access denied opens the waiting window with eraNova false; that window's Closed handler
         // ends the app.
-        if (licenseResult.Resultado == TipoResultadoLicenca.AcessoNegado)
+        if (licenseResult.Resultado == TipoResultadoLicenca.AguardarLiberacao)
         {
             Log.Warning("[LICENSE] Aguardando liberação da workstation.");
             MostrarAguardandoLiberacao(eraNova: false, app);
@@ -166,8 +166,8 @@ public static class ApplicationHost
         }
 
         // A workstation repeats the first-access check and falls through to the normal flow only
-        // on Sucesso. The server goes back to login instead.
-        if (licenseResult.Resultado == TipoResultadoLicenca.ReativacaoNecessaria)
+        // on Abrir. The server goes back to login instead.
+        if (licenseResult.Resultado == TipoResultadoLicenca.Reativar)
         {
             Log.Warning("[LICENSE] Reativação necessária: {Mensagem}", licenseResult.Mensagem);
 
@@ -176,14 +176,14 @@ public static class ApplicationHost
                 var primeiroAcesso = await licenseService.ValidarPrimeiroAcessoAsync(
                     TipoInstalacao.Workstation, string.Empty, string.Empty);
 
-                if (primeiroAcesso.Resultado == TipoResultadoLicenca.AcessoNegado)
+                if (primeiroAcesso.Resultado == TipoResultadoLicenca.AguardarLiberacao)
                 {
                     // Nova máquina detectada na fase de reativação — aguarda liberação.
                     MostrarAguardandoLiberacao(eraNova: true, app);
                     return;
                 }
 
-                if (primeiroAcesso.Resultado != TipoResultadoLicenca.Sucesso)
+                if (primeiroAcesso.Resultado != TipoResultadoLicenca.Abrir)
                 {
                     GDMessageBox.Show(
                         primeiroAcesso.Mensagem, "BririLix — Licença",
