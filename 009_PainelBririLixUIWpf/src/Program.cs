@@ -1,5 +1,4 @@
 using System.IO;
-using System.Reflection;
 using System.Windows;
 using Microsoft.Extensions.Configuration;
 using Microsoft.Extensions.DependencyInjection;
@@ -60,17 +59,10 @@ public static class Program
 
             sp.GetRequiredService<IDbManager>().EnsureSchemaAsync().GetAwaiter().GetResult();
 
-            // Only a server that already holds its local record starts without the login.
-            var registrado = !instalacao.EhWorkstation
-                && sp.GetRequiredService<ILicenseService>().TemRegistroLocalAsync().GetAwaiter().GetResult();
-
-            Log.Information("[STARTUP] Painel {Versao} — {Modo}.", sessao.VersaoPainel,
-                registrado ? "servidor registrado, sem login" : "com login");
-
-            if (registrado)
-                ApplicationHost.LancarSemLogin(sp);
-            else
-                ApplicationHost.LancarComLogin(sp);
+            // LancarSemLogin skips the licence checks, so every start goes through LancarComLogin,
+            // which asks for the login only when the installation needs it.
+            Log.Information("[STARTUP] Painel {Versao}.", sessao.VersaoPainel);
+            ApplicationHost.LancarComLogin(sp);
 
             return 0;
         }

@@ -8,14 +8,6 @@ namespace DevExpress.Xpf.Editors;
 
 public class EditValueChangedEventArgs : RoutedEventArgs
 {
-    public EditValueChangedEventArgs(object? oldValue, object? newValue)
-    {
-        OldValue = oldValue;
-        NewValue = newValue;
-    }
-
-    public object? OldValue { get; }
-    public object? NewValue { get; }
 }
 
 public delegate void EditValueChangedEventHandler(object sender, EditValueChangedEventArgs e);
@@ -23,16 +15,12 @@ public delegate void EditValueChangedEventHandler(object sender, EditValueChange
 /// <summary>Single-line text editor: a WPF <see cref="TextBox"/>; every text change is an edit-value change.</summary>
 public class TextEdit : TextBox
 {
-    private string _anterior = string.Empty;
-
     public event EditValueChangedEventHandler? EditValueChanged;
 
     protected override void OnTextChanged(TextChangedEventArgs e)
     {
         base.OnTextChanged(e);
-        var anterior = _anterior;
-        _anterior = Text;
-        EditValueChanged?.Invoke(this, new EditValueChangedEventArgs(anterior, Text));
+        EditValueChanged?.Invoke(this, new EditValueChangedEventArgs());
     }
 }
 
@@ -43,7 +31,6 @@ public class TextEdit : TextBox
 public class PasswordBoxEdit : ContentControl
 {
     private readonly PasswordBox _caixa = new();
-    private string _anterior = string.Empty;
 
     public event EditValueChangedEventHandler? EditValueChanged;
 
@@ -51,12 +38,7 @@ public class PasswordBoxEdit : ContentControl
     {
         Content = _caixa;
         Focusable = false;
-        _caixa.PasswordChanged += (_, _) =>
-        {
-            var anterior = _anterior;
-            _anterior = _caixa.Password;
-            EditValueChanged?.Invoke(this, new EditValueChangedEventArgs(anterior, _caixa.Password));
-        };
+        _caixa.PasswordChanged += (_, _) => EditValueChanged?.Invoke(this, new EditValueChangedEventArgs());
     }
 
     public string Password

@@ -15,6 +15,8 @@ public partial class PainelPrincipalView
         _releaseNotes = releaseNotes;
         InitializeComponent();
         DataContext = _vm = vm;
+        // The app runs with OnExplicitShutdown, so closing the panel must end it.
+        Closed += (_, _) => System.Windows.Application.Current?.Shutdown();
         // Initialization waits for Loaded so it starts only after the window has been shown.
         Loaded += async (_, _) => await vm.InicializarAsync();
 
