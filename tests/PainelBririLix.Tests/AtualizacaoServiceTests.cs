@@ -1,5 +1,4 @@
 using System.Net;
-using System.Net.Sockets;
 using System.Text;
 using Dapper;
 using PainelBririLix.Application.DTOs;
@@ -65,7 +64,7 @@ public class AtualizacaoServiceTests
         var conteudo = new byte[300_000];
         Random.Shared.NextBytes(conteudo);
 
-        var porta = PortaLivre();
+        var porta = ApiBririLixFixture.PortaLivre();
         using var listener = new HttpListener();
         listener.Prefixes.Add($"http://localhost:{porta}/");
         listener.Start();
@@ -106,15 +105,6 @@ public class AtualizacaoServiceTests
         await servico.ChamarBuddyWinSilenciosoAsync(exe, noBkp: true, noVacuum: false);
 
         Assert.Equal($"{b.Pasta} /silenciosa/acessopainel/nobkp", File.ReadAllText(Path.Combine(b.Pasta, "chamada.txt")).Trim());
-    }
-
-    private static int PortaLivre()
-    {
-        var l = new TcpListener(IPAddress.Loopback, 0);
-        l.Start();
-        var porta = ((IPEndPoint)l.LocalEndpoint).Port;
-        l.Stop();
-        return porta;
     }
 
     private sealed class ProgressoSincrono(Action<int> acao) : IProgress<int>

@@ -17,7 +17,7 @@ public class ValidacaoServiceTests(ApiBririLixFixture api) : IClassFixture<ApiBr
     /// <summary>ValidacaoService como o painel o monta, sobre o banco temporário e a API em <paramref name="urlApi"/>.</summary>
     internal static ValidacaoService Criar(BancoTemp b, string urlApi = "http://localhost:1")
     {
-        var api = Options.Create(new BririLixApiOptions { BaseUrl = urlApi, TimeoutSegundos = 10 });
+        var api = Options.Create(new BririLixApiOptions { BaseUrl = urlApi });
         b.Sessao.Fingerprint = "fp-0001";
         (b.Sessao.PlacaMaeId, b.Sessao.BiosSerial, b.Sessao.SystemUuid, b.Sessao.SistemaOperacional) = ("MB1", "BIOS1", "UUID1", "Linux");
         return new ValidacaoService(b.Painel,
@@ -58,6 +58,7 @@ public class ValidacaoServiceTests(ApiBririLixFixture api) : IClassFixture<ApiBr
     {
         using var b = await BancoTemp.CriarAsync();
         var servico = Criar(b, api.BaseUrl);
+        Assert.True(await servico.SincronizacaoDiariaNecessariaAsync());
         await servico.ValidaUsuarioApiAsync(Email, "exemplo123");
         using var conn = b.Db.CreateConnection();
         await conn.ExecuteAsync("UPDATE configuracao_painel SET data_ultimo_acesso = @d",
@@ -126,20 +127,6 @@ public class ValidacaoServiceTests(ApiBririLixFixture api) : IClassFixture<ApiBr
 
         Assert.False(await servico.ValidaPrimeiroAcessoAsync());
         Assert.Equal("Escritório", b.Sessao.Cliente!.RazaoSocial);
-    }
-
-    [Fact]
-    public async Task SincronizacaoDiaria_NecessariaSemAcessoOuComAcessoAnteriorAHoje()
-    {
-        using var b = await BancoTemp.CriarAsync();
-        var servico = Criar(b);
-        Assert.True(await servico.SincronizacaoDiariaNecessariaAsync());
-
-        await b.Painel.AtualizarConfiguracaoAsync(new ConfiguracaoDto { CnpjCliente = Cnpj, DataUltimoAcesso = DateTime.Today.AddSeconds(-1) });
-        Assert.True(await servico.SincronizacaoDiariaNecessariaAsync());
-
-        await b.Painel.AtualizarConfiguracaoAsync(new ConfiguracaoDto { CnpjCliente = Cnpj, DataUltimoAcesso = DateTime.Today });
-        Assert.False(await servico.SincronizacaoDiariaNecessariaAsync());
     }
 
     [Fact]

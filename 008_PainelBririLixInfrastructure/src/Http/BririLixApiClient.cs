@@ -14,7 +14,7 @@ public sealed class BririLixApiClient : IBririLixApiClient
     /// <summary>
     /// Texto que o login procura para tratar a falha como erro de conexão.
     /// </summary>
-    public const string ServidorNaoEncontrado =
+    private const string ServidorNaoEncontrado =
         "Servidor de autenticação não encontrado, verifique sua conexão com a internet ou entre em contato com o suporte BririLix";
 
     private readonly HttpClient _http;

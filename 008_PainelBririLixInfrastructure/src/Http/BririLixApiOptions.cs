@@ -5,15 +5,7 @@ namespace PainelBririLix.Infrastructure.Http;
 /// </summary>
 public sealed class BririLixApiOptions
 {
-    public const string Secao = "BririLixApi";
-
     public string BaseUrl { get; set; } = "http://localhost:3001";
 
-    public int TimeoutSegundos { get; set; } = 30;
-
-    internal HttpClient CriarHttpClient() => new()
-    {
-        BaseAddress = new Uri(BaseUrl.TrimEnd('/') + "/"),
-        Timeout = TimeSpan.FromSeconds(TimeoutSegundos)
-    };
+    internal HttpClient CriarHttpClient() => new() { BaseAddress = new Uri(BaseUrl.TrimEnd('/') + "/") };
 }
