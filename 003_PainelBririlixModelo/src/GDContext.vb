@@ -5,7 +5,6 @@
 Public Class GDContext
     Public Shared ReadOnly Property Instancia As New GDContext
 
-    ' Os diretórios vêm de ParametrosGlobais, que os deriva da pasta de início do painel.
     Public ReadOnly Property DiretorioPainel As String
         Get
             Return ParametrosGlobais.DiretorioPainel

@@ -6,15 +6,14 @@ Imports Dapper
 Public Class AlteraEstruturaDBDAL
     ''' <summary>
     ''' Executa o script quando a tabela não existe; com recriar, a tabela existente é excluída
-    ''' antes. Retorna True quando o script foi executado.
+    ''' antes.
     ''' </summary>
-    Public Function AlteraEstruturaTabela(nomeTabela As String, script As String, recriar As Boolean) As Boolean
+    Public Sub AlteraEstruturaTabela(nomeTabela As String, script As String, recriar As Boolean)
         Using conn = New DbManager().AbreConexaoComBanco()
             Dim existe = conn.ExecuteScalar(Of Integer)("SELECT COUNT(*) FROM sqlite_master WHERE type = 'table' AND name = @nome", New With {.nome = nomeTabela}) > 0
-            If existe AndAlso Not recriar Then Return False
+            If existe AndAlso Not recriar Then Return
             If existe Then conn.Execute("DROP TABLE """ & nomeTabela.Replace("""", """""") & """")
             conn.Execute(script)
-            Return True
         End Using
-    End Function
+    End Sub
 End Class

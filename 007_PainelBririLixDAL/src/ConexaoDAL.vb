@@ -5,24 +5,8 @@ Imports PainelBririlix.Modelo
 ''' Grava, lista e exclui as conexões de banco de dados do cliente (tabela conexao).
 ''' </summary>
 Public Class ConexaoDAL
-    Private ReadOnly _dbManager As DbManager
-
-    Public Sub New(dbManager As DbManager)
-        If dbManager Is Nothing Then Throw New ArgumentNullException(NameOf(dbManager))
-        Me._dbManager = dbManager
-    End Sub
-
-    Public Sub New()
-        Me._dbManager = Nothing
-    End Sub
-
-    Private Function AbrirConexao() As System.Data.SQLite.SQLiteConnection
-        Dim manager = If(_dbManager, New DbManager())
-        Return manager.AbreConexaoComBanco()
-    End Function
-
     Public Function BuscaConexao() As List(Of ModeloConexao)
-        Using conn = AbrirConexao()
+        Using conn = New DbManager().AbreConexaoComBanco()
             Dim linhas = conn.Query(Of Entity.ConexaoAtualizacao)("SELECT * FROM conexao ORDER BY id").ToList()
             Return linhas.Select(Function(c) New ModeloConexao With {
                 .Id = c.Id,
@@ -37,7 +21,7 @@ Public Class ConexaoDAL
     End Function
 
     Public Sub GravaConexao(conexao As ModeloConexao)
-        Using conn = AbrirConexao()
+        Using conn = New DbManager().AbreConexaoComBanco()
             conn.Execute("INSERT INTO conexao (tipo_conexao, descricao, servidor, porta, usuario, senha, banco_dados) VALUES (@TipoConexao, @Descricao, @Servidor, @Porta, @Usuario, @Senha, @BancoDados)",
                          New With {.TipoConexao = conexao.tipoConexao, .Descricao = conexao.descricao, .Servidor = conexao.servidor,
                                    .Porta = conexao.porta, .Usuario = conexao.usuario, .Senha = conexao.senha, .BancoDados = conexao.bancoDados})
@@ -45,7 +29,7 @@ Public Class ConexaoDAL
     End Sub
 
     Public Sub ExcluiConexao(id As Integer)
-        Using conn = AbrirConexao()
+        Using conn = New DbManager().AbreConexaoComBanco()
             conn.Execute("DELETE FROM conexao WHERE id = @id", New With {.id = id})
         End Using
     End Sub

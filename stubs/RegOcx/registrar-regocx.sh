@@ -3,7 +3,7 @@
 # "RegOcx versão 2.0" that ValidaRegOcx looks for (HKLM\SOFTWARE\Microsoft\Windows\CurrentVersion\
 # Uninstall) into Mono's registry, which is a folder of files (/etc/mono/registry; needs root).
 set -euo pipefail
-chave="${MONO_REGISTRO:-/etc/mono/registry}/LocalMachine/software/microsoft/windows/currentversion/uninstall/regocx"
+chave="/etc/mono/registry/LocalMachine/software/microsoft/windows/currentversion/uninstall/regocx"
 mkdir -p "$chave"
 cat > "$chave/values.xml" <<'XML'
 <values>

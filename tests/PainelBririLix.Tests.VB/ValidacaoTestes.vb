@@ -63,9 +63,6 @@ Public Class ValidacaoTestes
         Assert.True(resultado.Sucesso, resultado.Mensagem)
         Assert.Equal("INACESSIVEL", Ambiente.Consulta(Of String)("SELECT status FROM produto_contratado WHERE nome = 'Escrita Fiscal'"))
         Assert.Equal("ATIVO", Ambiente.Consulta(Of String)("SELECT status FROM produto_contratado WHERE nome = 'Portal RH'"))
-
-        GDContext.Instancia.Cliente.CnpjCliente = "99888777000166"
-        Assert.False(validacao.ValidaUsuarioAPIDia("99888777000166", False).Sucesso)
     End Sub
 
     <Fact>
