@@ -12,26 +12,19 @@ Public Class PainelBririLixModernXtraForm
 
     Private Const LARGURA_CARTAO As Integer = 180
     Private Const ALTURA_CARTAO As Integer = 100
-    Private Const LARGURA_TELA As Integer = 640
 
     Private ReadOnly _appContext As GDContext = GDContext.Instancia
     Private ReadOnly _validacao As New Validacao(_appContext)
     Private ReadOnly _validacaoLocal As New ValidacoesMaquinaLocal(_appContext)
 
-    Friend ReadOnly ClienteLabelControl As New LabelControl()
     Friend ReadOnly CarrosselPanel As New FlowLayoutPanel()
-    Friend WithEvents AnteriorSimpleButton As New SimpleButton()
-    Friend WithEvents ProximoSimpleButton As New SimpleButton()
     Friend ReadOnly SerialPanelControl As New PanelControl()
-    Friend ReadOnly SerialLabelControl As New LabelControl()
+    Private ReadOnly SerialLabelControl As New LabelControl()
     Friend ReadOnly SerialTextEdit As New TextEdit()
     Friend WithEvents ValidarSerialSimpleButton As New SimpleButton()
 
     ' O produto clicado que espera o serial desta workstation.
     Private _produtoAguardandoSerial As Produto
-
-    Private Sub New()
-    End Sub
 
     ''' <summary>
     ''' O painel com um cartão por produto contratado de GDContext.Cliente marcado em MostrarPainel.
@@ -45,24 +38,13 @@ Public Class PainelBririLixModernXtraForm
 
     Private Sub MontarTela()
         Text = "Painel BririLix"
-        ClientSize = New Size(LARGURA_TELA, 260)
+        ClientSize = New Size(640, 200)
         MaximizeBox = False
 
-        ClienteLabelControl.Location = New Point(16, 12)
-        ClienteLabelControl.Text = _appContext.Cliente?.RazaoSocial
-
-        AnteriorSimpleButton.Text = "<"
-        AnteriorSimpleButton.Size = New Size(28, ALTURA_CARTAO)
-        AnteriorSimpleButton.Location = New Point(8, 40)
-
-        CarrosselPanel.Location = New Point(40, 36)
-        CarrosselPanel.Size = New Size(LARGURA_TELA - 80, ALTURA_CARTAO + 24)
+        CarrosselPanel.Location = New Point(16, 8)
+        CarrosselPanel.Size = New Size(608, ALTURA_CARTAO + 24)
         CarrosselPanel.WrapContents = False
         CarrosselPanel.AutoScroll = True
-
-        ProximoSimpleButton.Text = ">"
-        ProximoSimpleButton.Size = New Size(28, ALTURA_CARTAO)
-        ProximoSimpleButton.Location = New Point(LARGURA_TELA - 36, 40)
 
         SerialLabelControl.Location = New Point(8, 8)
         SerialTextEdit.Location = New Point(8, 28)
@@ -70,22 +52,17 @@ Public Class PainelBririLixModernXtraForm
         ValidarSerialSimpleButton.Text = "Validar serial"
         ValidarSerialSimpleButton.Location = New Point(420, 26)
         ValidarSerialSimpleButton.Size = New Size(120, 24)
-        SerialPanelControl.Location = New Point(40, 170)
-        SerialPanelControl.Size = New Size(LARGURA_TELA - 80, 60)
+        SerialPanelControl.Location = New Point(16, 136)
+        SerialPanelControl.Size = New Size(608, 60)
         SerialPanelControl.Controls.Add(SerialLabelControl)
         SerialPanelControl.Controls.Add(SerialTextEdit)
         SerialPanelControl.Controls.Add(ValidarSerialSimpleButton)
         SerialPanelControl.Visible = False
 
-        Controls.Add(ClienteLabelControl)
-        Controls.Add(AnteriorSimpleButton)
         Controls.Add(CarrosselPanel)
-        Controls.Add(ProximoSimpleButton)
         Controls.Add(SerialPanelControl)
 
         EstiloFormulario.AplicarEstiloModerno(Me, True)
-        EstiloFormulario.EstiloSecundario(AnteriorSimpleButton)
-        EstiloFormulario.EstiloSecundario(ProximoSimpleButton)
         EstiloFormulario.EstiloAcento(ValidarSerialSimpleButton)
     End Sub
 
@@ -150,19 +127,6 @@ Public Class PainelBririLixModernXtraForm
             .WorkingDirectory = IO.Path.GetDirectoryName(caminho),
             .UseShellExecute = False
         })
-    End Sub
-
-    Private Sub AnteriorSimpleButton_Click(sender As Object, e As EventArgs) Handles AnteriorSimpleButton.Click
-        RolarCarrossel(-LARGURA_CARTAO)
-    End Sub
-
-    Private Sub ProximoSimpleButton_Click(sender As Object, e As EventArgs) Handles ProximoSimpleButton.Click
-        RolarCarrossel(LARGURA_CARTAO)
-    End Sub
-
-    Private Sub RolarCarrossel(deslocamento As Integer)
-        ' AutoScrollPosition é lida negativa e escrita positiva.
-        CarrosselPanel.AutoScrollPosition = New Point(Math.Max(0, -CarrosselPanel.AutoScrollPosition.X + deslocamento), 0)
     End Sub
 
     Protected Overrides Sub OnFormClosed(e As FormClosedEventArgs)

@@ -8,22 +8,15 @@ Public Class ValidacaoSplashScreen
 
     Public Sub New()
         BackColor = Color.FromArgb(30, 42, 58)
-        ClientSize = New Size(320, 90)
+        ClientSize = New Size(320, 64)
 
-        Dim mensagem As New Label() With {
+        Controls.Add(New Label() With {
             .Text = "Validando acesso, aguarde...",
             .ForeColor = Color.White,
             .Font = New Font("Segoe UI", 11.0F, FontStyle.Regular),
             .AutoSize = True,
             .Location = New Point(24, 20)
-        }
-        Dim progresso As New ProgressBar() With {
-            .Style = ProgressBarStyle.Marquee,
-            .Location = New Point(24, 54),
-            .Size = New Size(272, 14)
-        }
-        Controls.Add(mensagem)
-        Controls.Add(progresso)
+        })
     End Sub
 
 End Class

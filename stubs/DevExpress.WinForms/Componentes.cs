@@ -6,7 +6,6 @@ using System.ComponentModel;
 using System.Drawing;
 using System.Globalization;
 using System.IO;
-using System.Threading;
 using System.Windows.Forms;
 
 namespace DevExpress.Utils
@@ -43,7 +42,6 @@ namespace DevExpress.Utils
 
     public class ImageCollection : Component, ISupportInitialize
     {
-        public ImageCollection() { }
         public ImageCollection(IContainer container) { container?.Add(this); }
 
         public ImageCollectionImages Images { get; } = new ImageCollectionImages();
@@ -64,7 +62,6 @@ namespace DevExpress.Utils.Behaviors
     /// <summary>Holds no behaviours: the forms attach none.</summary>
     public class BehaviorManager : Component, ISupportInitialize
     {
-        public BehaviorManager() { }
         public BehaviorManager(IContainer container) { container?.Add(this); }
         public void BeginInit() { }
         public void EndInit() { }
@@ -89,8 +86,6 @@ namespace DevExpress.XtraSplashScreen
     public static class SplashScreenManager
     {
         private static Form _splash;
-
-        public static bool IsSplashFormVisible => _splash != null && !_splash.IsDisposed && _splash.Visible;
 
         public static void ShowForm(Form parentForm, Type splashFormType)
         {

@@ -3,7 +3,6 @@
 using System;
 using System.ComponentModel;
 using System.Drawing;
-using System.IO;
 using System.Windows.Forms;
 using DevExpress.LookAndFeel;
 using DevExpress.Utils;
@@ -12,9 +11,9 @@ using DevExpress.XtraEditors.Repository;
 
 namespace DevExpress.XtraEditors
 {
-    public enum ImageLocation { Default, TopCenter, TopLeft, TopRight, MiddleCenter, MiddleLeft, MiddleRight, BottomCenter, BottomLeft, BottomRight }
-    public enum ImageAlignToText { None, LeftTop, LeftCenter, LeftBottom, RightTop, RightCenter, RightBottom, TopLeft, TopCenter, TopRight, BottomLeft, BottomCenter, BottomRight }
-    public enum Alignment { Default, Near, Center, Far }
+    public enum ImageLocation { Default, TopCenter, MiddleCenter, MiddleLeft, MiddleRight }
+    public enum ImageAlignToText { None, TopCenter }
+    public enum Alignment { Default, Center }
 
     public class FormIconOptions
     {
@@ -56,7 +55,6 @@ namespace DevExpress.XtraEditors
                     case ImageLocation.MiddleLeft: _botao.TextImageRelation = TextImageRelation.ImageBeforeText; break;
                     case ImageLocation.MiddleRight: _botao.TextImageRelation = TextImageRelation.TextBeforeImage; break;
                     case ImageLocation.TopCenter: _botao.TextImageRelation = TextImageRelation.ImageAboveText; break;
-                    case ImageLocation.BottomCenter: _botao.TextImageRelation = TextImageRelation.TextAboveImage; break;
                     default: _botao.TextImageRelation = TextImageRelation.Overlay; _botao.ImageAlign = ContentAlignment.MiddleCenter; break;
                 }
             }
@@ -114,11 +112,7 @@ namespace DevExpress.XtraEditors
         public RepositoryItemComboBox Properties { get; }
 
         /// <summary>The selected item, or the typed text when nothing is selected.</summary>
-        public object EditValue
-        {
-            get => SelectedItem ?? (string.IsNullOrEmpty(Text) ? null : Text);
-            set { SelectedItem = value; if (SelectedItem == null) Text = value?.ToString() ?? string.Empty; }
-        }
+        public object EditValue => SelectedItem ?? (string.IsNullOrEmpty(Text) ? null : Text);
     }
 
     public class CheckEdit : CheckBox
@@ -140,12 +134,7 @@ namespace DevExpress.XtraEditors
 
         public RepositoryItemPictureEdit Properties { get; }
 
-        /// <summary>The picture: an Image, or the bytes of one.</summary>
-        public object EditValue
-        {
-            get => Image;
-            set => Image = value is byte[] bytes ? Image.FromStream(new MemoryStream(bytes)) : value as Image;
-        }
+        public object EditValue { get => Image; set => Image = value as Image; }
     }
 
     public class ProgressBarControl : ProgressBar
@@ -153,45 +142,36 @@ namespace DevExpress.XtraEditors
         public object EditValue { get => Value; set => Value = Convert.ToInt32(value); }
     }
 
-    /// <summary>A line across the control, horizontal or vertical.</summary>
+    /// <summary>A line through the middle of the control, horizontal or vertical.</summary>
     public class SeparatorControl : Control
     {
-        private Orientation _lineOrientation = Orientation.Horizontal;
-
         public SeparatorControl() { SetStyle(ControlStyles.ResizeRedraw, true); }
 
-        public Orientation LineOrientation { get => _lineOrientation; set { _lineOrientation = value; Invalidate(); } }
-        public Alignment LineAlignment { get; set; } = Alignment.Center;
+        public Orientation LineOrientation { get; set; }
+        public Alignment LineAlignment { get; set; }
 
         protected override void OnPaint(PaintEventArgs e)
         {
             base.OnPaint(e);
             if (LineOrientation == Orientation.Horizontal)
-            {
-                int y = LineAlignment == Alignment.Near ? 0 : LineAlignment == Alignment.Far ? Height - 1 : Height / 2;
-                e.Graphics.DrawLine(SystemPens.ControlDark, 0, y, Width, y);
-            }
+                e.Graphics.DrawLine(SystemPens.ControlDark, 0, Height / 2, Width, Height / 2);
             else
-            {
-                int x = LineAlignment == Alignment.Near ? 0 : LineAlignment == Alignment.Far ? Width - 1 : Width / 2;
-                e.Graphics.DrawLine(SystemPens.ControlDark, x, 0, x, Height);
-            }
+                e.Graphics.DrawLine(SystemPens.ControlDark, Width / 2, 0, Width / 2, Height);
         }
     }
 }
 
 namespace DevExpress.XtraEditors.Controls
 {
-    public enum ButtonPredefines { Glyph, Close, Right, Left, Up, Down, Ok, Plus, Minus, Redo, Undo, Delete, Ellipsis, Combo, DropDown, SpinUp, SpinDown, Search, Clear, Separator }
-    public enum BorderStyles { Default, NoBorder, Simple, Flat, HotFlat, UltraFlat, Style3D, Office2003 }
-    public enum CameraMenuItemVisibility { Auto, Always, Never }
-    public enum PictureSizeMode { Clip, Stretch, Zoom, StretchHorizontal, StretchVertical, Squeeze }
+    public enum ButtonPredefines { Combo }
+    public enum BorderStyles { Default, NoBorder }
+    public enum CameraMenuItemVisibility { Auto }
+    public enum PictureSizeMode { Clip, Stretch }
 
+    /// <summary>The combo's drop-down button, which the ComboBox draws itself.</summary>
     public class EditorButton
     {
-        public EditorButton() { }
-        public EditorButton(ButtonPredefines kind) { Kind = kind; }
-        public ButtonPredefines Kind { get; set; }
+        public EditorButton(ButtonPredefines kind) { }
     }
 
     public class EditorButtonCollection : System.Collections.ObjectModel.Collection<EditorButton>
@@ -252,8 +232,8 @@ namespace DevExpress.XtraEditors.Repository
         public AppearanceObject AppearanceDisabled { get; } = new AppearanceObject();
         public AppearanceObject AppearanceFocused { get; } = new AppearanceObject();
         public AppearanceObject AppearanceReadOnly { get; } = new AppearanceObject();
-        public DefaultBoolean AllowScrollOnMouseWheel { get; set; } = DefaultBoolean.Default;
-        public DefaultBoolean AllowZoom { get; set; } = DefaultBoolean.Default;
+        public DefaultBoolean AllowScrollOnMouseWheel { get; set; }
+        public DefaultBoolean AllowZoom { get; set; }
         public CameraMenuItemVisibility ShowCameraMenuItem { get; set; }
 
         public BorderStyles BorderStyle
@@ -268,8 +248,7 @@ namespace DevExpress.XtraEditors.Repository
             set
             {
                 _sizeMode = value;
-                _dono.SizeMode = value == PictureSizeMode.Stretch ? PictureBoxSizeMode.StretchImage
-                    : value == PictureSizeMode.Clip ? PictureBoxSizeMode.Normal : PictureBoxSizeMode.Zoom;
+                _dono.SizeMode = value == PictureSizeMode.Stretch ? PictureBoxSizeMode.StretchImage : PictureBoxSizeMode.Normal;
             }
         }
     }

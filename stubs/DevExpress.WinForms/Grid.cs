@@ -114,7 +114,6 @@ namespace DevExpress.XtraGrid.Columns
         internal GridColumnCollection(Action alterada) { _alterada = alterada; }
 
         protected override void InsertItem(int index, GridColumn item) { base.InsertItem(index, item); _alterada(); }
-        protected override void RemoveItem(int index) { base.RemoveItem(index); _alterada(); }
         protected override void ClearItems() { base.ClearItems(); _alterada(); }
     }
 }

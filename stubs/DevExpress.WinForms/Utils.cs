@@ -9,10 +9,10 @@ using System.Windows.Forms;
 
 namespace DevExpress.Utils
 {
-    public enum HorzAlignment { Default, Near, Center, Far }
-    public enum VertAlignment { Default, Top, Center, Bottom }
-    public enum DefaultBoolean { True, False, Default }
-    public enum SvgImageColorizationMode { Default, None, Full, CommonPalette }
+    public enum HorzAlignment { Default, Center }
+    public enum VertAlignment { Default, Center }
+    public enum DefaultBoolean { True, False }
+    public enum SvgImageColorizationMode { Default, Full }
 
     public class AppearanceOptions
     {
@@ -67,8 +67,8 @@ namespace DevExpress.Utils
         private void AplicarAlinhamento()
         {
             if (!(_dono is Label label)) return;
-            int coluna = TextOptions.HAlignment == HorzAlignment.Center ? 1 : TextOptions.HAlignment == HorzAlignment.Far ? 2 : 0;
-            int linha = TextOptions.VAlignment == VertAlignment.Center ? 1 : TextOptions.VAlignment == VertAlignment.Bottom ? 2 : 0;
+            int coluna = TextOptions.HAlignment == HorzAlignment.Center ? 1 : 0;
+            int linha = TextOptions.VAlignment == VertAlignment.Center ? 1 : 0;
             label.TextAlign = (ContentAlignment)(1 << (linha * 4 + coluna));
         }
     }
@@ -76,10 +76,10 @@ namespace DevExpress.Utils
 
 namespace DevExpress.LookAndFeel
 {
-    public enum LookAndFeelStyle { Flat, UltraFlat, Style3D, Office2003, WindowsXP, Skin }
+    public enum LookAndFeelStyle { Skin, UltraFlat }
 
     public class UserLookAndFeel
     {
-        public LookAndFeelStyle Style { get; set; } = LookAndFeelStyle.Skin;
+        public LookAndFeelStyle Style { get; set; }
     }
 }

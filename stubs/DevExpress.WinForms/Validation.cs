@@ -7,39 +7,26 @@ using System.Windows.Forms;
 namespace DevExpress.XtraEditors.DXErrorProvider
 {
     public enum ValidationMode { Default, Auto, Manual }
-    public enum ConditionOperator { None, Equals, NotEquals, Between, NotBetween, Less, Greater, GreaterOrEqual, LessOrEqual, BeginsWith, EndsWith, Contains, NotContains, Like, NotLike, IsBlank, IsNotBlank, AnyOf, NotAnyOf }
+    public enum ConditionOperator { None, IsNotBlank }
 
-    public abstract class ValidationRuleBase
-    {
-        public string ErrorText { get; set; }
-        public abstract bool Validate(Control control, object value);
-    }
-
-    /// <summary>Only the blank checks are used by the forms.</summary>
-    public class ConditionValidationRule : ValidationRuleBase
+    /// <summary>Only the IsNotBlank check is used by the forms.</summary>
+    public class ConditionValidationRule
     {
         public ConditionOperator ConditionOperator { get; set; }
+        public string ErrorText { get; set; }
 
-        public override bool Validate(Control control, object value)
-        {
-            bool vazio = value == null || string.IsNullOrWhiteSpace(value.ToString());
-            switch (ConditionOperator)
-            {
-                case ConditionOperator.IsNotBlank: return !vazio;
-                case ConditionOperator.IsBlank: return vazio;
-                default: return true;
-            }
-        }
+        internal bool Validate(object value) =>
+            ConditionOperator != ConditionOperator.IsNotBlank || (value != null && !string.IsNullOrWhiteSpace(value.ToString()));
     }
 
     public class DXValidationProvider : Component
     {
-        private readonly Dictionary<Control, ValidationRuleBase> _regras = new Dictionary<Control, ValidationRuleBase>();
+        private readonly Dictionary<Control, ConditionValidationRule> _regras = new Dictionary<Control, ConditionValidationRule>();
         private readonly ErrorProvider _erros = new ErrorProvider { BlinkStyle = ErrorBlinkStyle.NeverBlink };
 
         public ValidationMode ValidationMode { get; set; }
 
-        public void SetValidationRule(Control control, ValidationRuleBase rule)
+        public void SetValidationRule(Control control, ConditionValidationRule rule)
         {
             if (!_regras.ContainsKey(control))
                 control.Validating += (s, e) => { if (ValidationMode == ValidationMode.Auto) Validate(control); };
@@ -51,7 +38,7 @@ namespace DevExpress.XtraEditors.DXErrorProvider
         {
             if (!_regras.TryGetValue(control, out var regra)) return true;
             object valor = control is ComboBoxEdit combo ? combo.EditValue : control.Text;
-            bool valido = regra.Validate(control, valor);
+            bool valido = regra.Validate(valor);
             _erros.SetError(control, valido ? string.Empty : regra.ErrorText ?? string.Empty);
             return valido;
         }

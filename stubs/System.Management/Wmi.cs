@@ -37,14 +37,12 @@ namespace System.Management
         internal ManagementObject(Dictionary<string, object> propriedades) : base(propriedades) { }
     }
 
-    public class ManagementObjectCollection : IEnumerable, IDisposable
+    public class ManagementObjectCollection : IEnumerable
     {
         private readonly List<ManagementObject> _objetos;
         internal ManagementObjectCollection(List<ManagementObject> objetos) { _objetos = objetos; }
 
-        public int Count => _objetos.Count;
         public IEnumerator GetEnumerator() => _objetos.GetEnumerator();
-        public void Dispose() { }
     }
 
     public class ManagementObjectSearcher : IDisposable
@@ -70,8 +68,8 @@ namespace System.Management
             {
                 var escolhidas = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase);
                 foreach (var par in todas)
-                    if (props.Contains("*") || props.Contains(par.Key, StringComparer.OrdinalIgnoreCase)) escolhidas[par.Key] = par.Value;
-                foreach (var p in props.Where(p => p != "*" && !escolhidas.ContainsKey(p)))
+                    if (props.Contains(par.Key, StringComparer.OrdinalIgnoreCase)) escolhidas[par.Key] = par.Value;
+                foreach (var p in props.Where(p => !escolhidas.ContainsKey(p)))
                     throw new ManagementException("Invalid query");
                 return new ManagementObject(escolhidas);
             }).ToList());

@@ -65,7 +65,7 @@ Public Class FormulariosTests
         Return form
     End Function
 
-    Private Shared Sub Esperar(condicao As Func(Of Boolean), Optional segundos As Integer = 60)
+    Friend Shared Sub Esperar(condicao As Func(Of Boolean), Optional segundos As Integer = 60)
         Dim limite = Date.Now.AddSeconds(segundos)
         While Not condicao() AndAlso Date.Now < limite
             Application.DoEvents()
@@ -75,7 +75,7 @@ Public Class FormulariosTests
     End Sub
 
     ''' <summary>Põe o stand-in do executável de um produto no caminho dado.</summary>
-    Private Shared Sub CopiarExecutavel(destino As String)
+    Friend Shared Sub CopiarExecutavel(destino As String)
         Dim configuracao = New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory).Parent.Name
         Directory.CreateDirectory(Path.GetDirectoryName(destino))
         File.Copy(Path.Combine(Ambiente.Raiz, "stubs", "ExecutavelProduto", "bin", configuracao, "net48", "ExecutavelProduto.exe"), destino, True)
@@ -98,7 +98,7 @@ Public Class FormulariosTests
     ''' Enquanto existir, passa a <c>resposta</c> cada janela modal do tipo dado que se abrir (uma
     ''' vez cada) e guarda o texto de cada GDMessageBox.
     ''' </summary>
-    Private NotInheritable Class Modais
+    Friend NotInheritable Class Modais
         Implements IDisposable
         Private ReadOnly _timer As New Windows.Forms.Timer With {.Interval = 30}
         Private ReadOnly _vistas As New HashSet(Of Form)
@@ -264,12 +264,19 @@ Public Class FormulariosTests
     End Sub
 
     <Fact>
-    Public Sub NovoBancoExigeOsCamposBuscaOsBancosDoServidorEGrava()
+    Public Sub NovoBancoComCampoVazioNaoGrava()
         Using form = Mostrar(New AdicionaDataBaseXtraForm()), caixas As New Modais("OK")
             Clicar(form, "okSimpleButton")
             Assert.Equal({"Por favor, preencha os campos obrigatórios."}, caixas.Mensagens)
             Assert.Empty(New Conexao().BuscaConexao())
+        End Using
+    End Sub
 
+    <Theory>
+    <InlineData(GetType(AdicionaDataBaseXtraForm))>
+    <InlineData(GetType(AdicionaDataBaseForm))>
+    Public Sub NovoBancoBuscaOsBancosDoServidorEGravaOTipoAccess(tipo As Type)
+        Using form = Mostrar(CType(Activator.CreateInstance(tipo), Form))
             Preencher(form, "DescricaoTextEdit", "Escritório", "ServidorTextEdit", "localhost", "PortaTextEdit", "5432", "UsuarioTextEdit", "postgres", "SenhaTextEdit", "postgres")
             Clicar(form, "BuscarSimpleButton")
             Dim bancos = Campo(Of ComboBoxEdit)(form, "BancoDadosComboBoxEdit")
@@ -283,22 +290,6 @@ Public Class FormulariosTests
             Assert.Equal({"Escritório", "localhost", "5432", "postgres", "postgres", "postgres"}, {gravada.descricao, gravada.servidor, gravada.porta, gravada.usuario, gravada.senha, gravada.bancoDados})
             Assert.Equal(2, gravada.tipoConexao)
             Assert.Equal({"|server=localhost|porta=5432|usuario=postgres|senha=postgres|bancodados=postgres|driver=1|"}, File.ReadAllLines(Path.Combine(_buddyWin, "config.txt")))
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub NovoBancoDoFormularioAntigoGravaOTipoAccess()
-        Using form = Mostrar(New AdicionaDataBaseForm())
-            Preencher(form, "DescricaoTextEdit", "Arquivo", "ServidorTextEdit", "localhost", "PortaTextEdit", "5432", "UsuarioTextEdit", "postgres", "SenhaTextEdit", "postgres")
-            Clicar(form, "BuscarSimpleButton")
-            Campo(Of ComboBoxEdit)(form, "BancoDadosComboBoxEdit").SelectedItem = "postgres"
-            Campo(Of ComboBoxEdit)(form, "ComboBoxEditTipoConexao").SelectedIndex = 1
-            Clicar(form, "okSimpleButton")
-
-            Assert.Equal(DialogResult.OK, form.DialogResult)
-            Dim gravada = New Conexao().BuscaConexao().Single()
-            Assert.Equal({"Arquivo", "postgres"}, {gravada.descricao, gravada.bancoDados})
-            Assert.Equal(2, gravada.tipoConexao)
         End Using
     End Sub
 

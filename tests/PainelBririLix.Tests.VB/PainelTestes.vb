@@ -22,10 +22,7 @@ Public Class PainelTestes
     Public Sub New(ambiente As Ambiente)
         ' O coff.dat que o instalador põe ao lado do programa.
         Ambiente.NovoBanco(Path.Combine(_contexto.DiretorioPainel, "coff.dat"))
-        Dim configuracao = New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory).Parent.Name
-        Directory.CreateDirectory(_pastaEscrita)
-        File.Copy(Path.Combine(Ambiente.Raiz, "stubs", "ExecutavelProduto", "bin", configuracao, "net48", "ExecutavelProduto.exe"),
-                  Path.Combine(_pastaEscrita, "EscritaFiscal.exe"), True)
+        FormulariosTests.CopiarExecutavel(Path.Combine(_pastaEscrita, "EscritaFiscal.exe"))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -45,8 +42,11 @@ Public Class PainelTestes
         Dim validacao As New Validacao()
         Assert.True(validacao.ValidaUsuarioAPI(Email, Senha).Sucesso)
         validacao.RegistrarWorkstation(IdProcessador, IdPlacaMae, "estacao", 0)
+        ' Só os produtos marcados para o painel ganham cartão.
+        Ambiente.Consulta(Of Integer)("UPDATE produto_contratado SET mostrar_painel = 0 WHERE codigo = 'GD-PORTALRH'")
         Using inicial = Programa.CriarFormularioInicial(IdProcessador, IdPlacaMae)
-            Assert.IsType(Of PainelBririLixModernXtraForm)(inicial)
+            Dim painel = Assert.IsType(Of PainelBririLixModernXtraForm)(inicial)
+            Assert.Equal({"Escrita Fiscal"}, painel.CarrosselPanel.Controls.Cast(Of Control)().Select(Function(c) CType(c.Tag, Produto).Nome))
         End Using
         Assert.Equal(validacao.ObterIdWorkstation(IdProcessador, IdPlacaMae), _contexto.WorkstationId)
         Assert.NotEqual(0, _contexto.WorkstationId)
@@ -76,14 +76,12 @@ Public Class PainelTestes
 
         Cartao(painel, "Escrita Fiscal").PerformClick()
         Dim registro = Path.Combine(_pastaEscrita, "execucoes.txt")
-        Dim espera = Stopwatch.StartNew()
-        While Not File.Exists(registro) AndAlso espera.Elapsed.TotalSeconds < 30
-            Threading.Thread.Sleep(200)
-        End While
-        Assert.Contains("executavel=EscritaFiscal.exe", File.ReadAllText(registro))
+        FormulariosTests.Esperar(Function() File.Exists(registro) AndAlso File.ReadAllText(registro).Contains("executavel=EscritaFiscal.exe"), 30)
 
-        Dim mensagem = MensagemMostrada(Sub() Cartao(painel, "Portal RH").PerformClick())
-        Assert.Contains(Path.Combine(_contexto.DiretorioBuddyWin, "PortalRH", "PortalRH.exe"), mensagem)
+        Using caixas As New FormulariosTests.Modais("OK")
+            Cartao(painel, "Portal RH").PerformClick()
+            Assert.Contains(Path.Combine(_contexto.DiretorioBuddyWin, "PortalRH", "PortalRH.exe"), caixas.Mensagens.Single())
+        End Using
     End Sub
 
     <Fact>
@@ -94,9 +92,10 @@ Public Class PainelTestes
         Cartao(painel, "Escrita Fiscal").PerformClick()
         Assert.True(painel.SerialPanelControl.Visible)
         painel.SerialTextEdit.Text = "SERIAL-DA-ESTACAO"
-        Dim mensagem = MensagemMostrada(Sub() painel.ValidarSerialSimpleButton.PerformClick())
-
-        Assert.Contains("Licença não autorizada", mensagem)
+        Using caixas As New FormulariosTests.Modais("OK")
+            painel.ValidarSerialSimpleButton.PerformClick()
+            Assert.Contains("Licença não autorizada", caixas.Mensagens.Single())
+        End Using
         Assert.Equal(0, Ambiente.Consulta(Of Integer)("SELECT COUNT(*) FROM workstation_produto"))
         Assert.False(File.Exists(Path.Combine(_pastaEscrita, "execucoes.txt")))
     End Sub
@@ -115,33 +114,6 @@ Public Class PainelTestes
 
     Private Shared Function Cartao(painel As PainelBririLixModernXtraForm, nome As String) As SimpleButton
         Return painel.CarrosselPanel.Controls.OfType(Of SimpleButton)().Single(Function(c) c.Text.StartsWith(nome))
-    End Function
-
-    ''' <summary>
-    ''' Roda a ação, fecha a GDMessageBox que ela abre e devolve os textos que a caixa mostrou.
-    ''' </summary>
-    Private Shared Function MensagemMostrada(acao As Action) As String
-        Dim textos As New List(Of String)
-        Using relogio As New Timer() With {.Interval = 100}
-            AddHandler relogio.Tick,
-                Sub()
-                    Dim caixa = Application.OpenForms.OfType(Of GDMessageBox)().FirstOrDefault()
-                    If caixa Is Nothing Then Return
-                    relogio.Stop()
-                    Dim pendentes As New Stack(Of Control)(caixa.Controls.Cast(Of Control)())
-                    While pendentes.Count > 0
-                        Dim controle = pendentes.Pop()
-                        textos.Add(controle.Text)
-                        For Each filho As Control In controle.Controls
-                            pendentes.Push(filho)
-                        Next
-                    End While
-                    caixa.Close()
-                End Sub
-            relogio.Start()
-            acao()
-        End Using
-        Return String.Join(" | ", textos)
     End Function
 
 End Class
