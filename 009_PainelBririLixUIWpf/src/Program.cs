@@ -125,7 +125,7 @@ public static class Program
         services.AddLogging(b => b.AddSerilog(dispose: false));
 
         // Options: the exe path (the root "BririLix" folder is found above it), the coff.dat path that
-        // ResolvedorDiretorios derives from it, and the API address from appsettings.json.
+        // ResolvedorDiretorios derives from it, and the API and downloads addresses from appsettings.json.
         services.Configure<AppCaminhoOptions>(o => o.CaminhoExecutavel = Environment.ProcessPath ?? string.Empty);
         services.AddOptions<DatabaseOptions>().Configure<IResolvedorDiretorios>(
             (o, diretorios) => o.ConnectionString = $"Data Source={diretorios.CaminhoBancoDados}");

@@ -59,6 +59,11 @@ Public Class AtualizarProdutosXtraForm
         Me.Controls.Add(selecionarBancoComboBoxEdit)
 
         For Each produto In produtos
+            ' What the update downloads, where it extracts and what it calls: the path the main panel starts.
+            produto.urlDownloadProduto = produto.LinkDownload
+            produto.executavel = New ValidacoesMaquinaLocal(_appContext).MapeaOCaminhoDoExecutavel(produto.Nome)
+            produto.pastaDestinoExtrair = IO.Path.GetDirectoryName(produto.executavel)
+            produto.pastaDestinoDownload = IO.Path.Combine(IO.Path.GetTempPath(), "BririLixUpdate", IO.Path.GetFileNameWithoutExtension(produto.executavel) & ".zip")
 
             Dim panel As New Panel() With {.Width = FlowLayoutPanel1.Width - 25, .Height = 50, .Padding = New Padding(0), .Margin = New Padding(0, 0, 0, 0)}
 

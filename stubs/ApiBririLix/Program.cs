@@ -1,7 +1,8 @@
 // Stand-in for the BririLix web API (sign-in, licence and update services), which cannot be had here.
 // Both panels (WinForms/VB and WPF/C#) call it. Sign-in answers from the accounts in contas.json;
 // every licence/serial request is always refused; the bank list is kept in memory; /downloads/
-// serves the files of the downloads folder. Default address http://localhost:3001 (--urls changes it).
+// serves the files of the downloads folder and /downloads.txt lists them. Default address
+// http://localhost:3001 (--urls changes it).
 using System.Collections.Concurrent;
 using System.Security.Cryptography;
 using System.Text;
@@ -117,6 +118,9 @@ app.UseStaticFiles(new StaticFileOptions
     RequestPath = "/downloads",
     ServeUnknownFileTypes = true
 });
+// The catalogue the WPF panel reads: one line per package, "name<*>true<*>file".
+app.MapGet("/downloads.txt", () => string.Join("\n", Directory.GetFiles(pastaDownloads, "*.zip").Order()
+    .Select(f => $"{Path.GetFileNameWithoutExtension(f)}<*>true<*>{Path.GetFileName(f)}")));
 
 app.Run();
 

@@ -313,15 +313,7 @@ Public Class FormulariosTests
         SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
         Assert.True(New Validacao().ValidaUsuarioAPI(Email, Senha).Sucesso)
         Call New Conexao().GravaConexao(NovaConexao("Matriz", "contabil"))
-        Dim raiz = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
         Dim produtos = GDContext.Instancia.Cliente.ProdutosContratados
-        For Each produto In produtos
-            Dim nome = produto.Nome.Replace(" ", "")
-            produto.urlDownloadProduto = produto.LinkDownload
-            produto.pastaDestinoDownload = Path.Combine(raiz, "Downloads", nome & ".zip")
-            produto.pastaDestinoExtrair = Path.Combine(raiz, "BuddyWin", nome)
-            produto.executavel = Path.Combine(raiz, "BuddyWin", nome, nome & ".exe")
-        Next
 
         Using form = Mostrar(New AtualizarProdutosXtraForm(produtos, "Escritório Exemplo")), caixas As New Modais("Sim", "OK")
             Dim iniciar = Controles(form).OfType(Of SimpleButton)().Single(Function(b) b.Text = "Iniciar Atualização")
@@ -348,12 +340,12 @@ Public Class FormulariosTests
             Assert.All(Controles(form).OfType(Of ProgressBarControl)(), Sub(barra) Assert.Equal(100, barra.EditValue))
             Assert.All(produtos, Sub(p) Assert.False(p.CheckBox.Checked OrElse p.CheckBox.Enabled))
         End Using
-        For Each produto In produtos
-            Assert.Equal({$"executavel={Path.GetFileName(produto.executavel)}", "argumentos=/silenciosa/acessopainel/novacuum",
+        For Each nome In {"EscritaFiscal", "PortalRH"}
+            Assert.Equal({$"executavel={nome}.exe", "argumentos=/silenciosa/acessopainel/novacuum",
                           "config_agente=|server=localhost|porta=5432|usuario=postgres|senha=segredo|bancodados=contabil|driver=1", ""},
-                         File.ReadAllLines(Path.Combine(produto.pastaDestinoExtrair, "execucoes.txt")))
+                         File.ReadAllLines(Path.Combine(_buddyWin, nome, "execucoes.txt")))
+            Directory.Delete(Path.Combine(_buddyWin, nome), True)
         Next
         Assert.Equal(1, Ambiente.Consulta(Of Integer)("SELECT vacum FROM configuracao_painel"))
-        Directory.Delete(raiz, True)
     End Sub
 End Class

@@ -1,18 +1,20 @@
 using System.Net;
 using System.Text;
 using Dapper;
+using Microsoft.Extensions.Options;
 using PainelBririLix.Application.DTOs;
 using PainelBririLix.Application.Services;
+using PainelBririLix.Infrastructure.Http;
 using PainelBririLix.Infrastructure.Services;
 
 namespace PainelBririLix.Tests;
 
 public class AtualizacaoServiceTests
 {
-    private static (AtualizacaoService Servico, ResolvedorDiretorios Dirs) Criar(BancoTemp b)
+    private static (AtualizacaoService Servico, ResolvedorDiretorios Dirs) Criar(BancoTemp b, BririLixApiOptions? api = null)
     {
         var dirs = Diretorios.Criar(Path.Combine(b.Pasta, "BririLix", "PainelBririLix", "painel.exe"));
-        return (new AtualizacaoService(b.Db, dirs), dirs);
+        return (new AtualizacaoService(b.Db, dirs, Options.Create(api ?? new BririLixApiOptions())), dirs);
     }
 
     [Fact]
@@ -27,6 +29,33 @@ public class AtualizacaoServiceTests
             await servico.ResolverUrlDownloadAsync("Portal RH", "C:\\BririLix\\BuddyWeb"));
         Assert.True(servico.EhProdutoTratamentoEspecial("BuddyWeb Administrativo"));
         Assert.False(servico.EhProdutoTratamentoEspecial("Escrita Fiscal"));
+    }
+
+    [Fact]
+    public async Task ResolverUrlDownload_LeOCatalogoDoEnderecoConfigurado()
+    {
+        using var b = await BancoTemp.CriarAsync();
+        var url = $"http://localhost:{ApiBririLixFixture.PortaLivre()}";
+        var (servico, dirs) = Criar(b, new BririLixApiOptions { UrlDownloads = url });
+        using var listener = new HttpListener();
+        listener.Prefixes.Add(url + "/");
+        listener.Start();
+        var servidor = Task.Run(async () =>
+        {
+            for (var i = 0; i < 2; i++)
+            {
+                var ctx = await listener.GetContextAsync();
+                if (ctx.Request.Url!.AbsolutePath == "/downloads.txt")
+                    await ctx.Response.OutputStream.WriteAsync("Escrita<*>false<*>EscritaAntiga.zip\nFolha<*>true<*>FolhaPagamento.zip\nEscrita<*>true<*>EscritaFiscal.zip\n"u8.ToArray());
+                else ctx.Response.StatusCode = 404;
+                ctx.Response.Close();
+            }
+        });
+
+        Assert.Equal(($"{url}/downloads/EscritaFiscal.zip", dirs.DiretorioBuddyWin), await servico.ResolverUrlDownloadAsync("Escrita Fiscal", null));
+        var erro = await Assert.ThrowsAsync<InvalidOperationException>(() => servico.ResolverUrlDownloadAsync("Contábil", null));
+        Assert.Equal("Produto 'Contábil' não encontrado no catálogo de downloads.", erro.Message);
+        await servidor;
     }
 
     [Fact]

@@ -74,6 +74,19 @@ public class ValidacaoServiceTests(ApiBririLixFixture api) : IClassFixture<ApiBr
     }
 
     [Fact]
+    public async Task CredenciaisLembradas_SobrevivemASincronizacaoDiaria()
+    {
+        using var b = await BancoTemp.CriarAsync();
+        var servico = Criar(b, api.BaseUrl);
+        await servico.ValidaUsuarioApiAsync(Email, "exemplo123");
+        await servico.SalvarCredenciaisLembrarAsync(Email, "exemplo123");
+
+        Assert.True((await servico.SincronizarDiariamenteAsync()).Sucesso);
+
+        Assert.Equal((Email, "exemplo123"), (await servico.CarregarCredenciaisLembrarAsync())!.Value);
+    }
+
+    [Fact]
     public async Task ResetarSenha_DaAMensagemDaApiNosDoisCasos()
     {
         using var b = await BancoTemp.CriarAsync();

@@ -539,11 +539,12 @@ public sealed class PainelRepository : IPainelRepository
     }
 
     /// <summary>
-    /// Replaces the single configuration row. Null flags are stored as 0 and a null date is stored
-    /// as NULL.
+    /// Replaces the single configuration row, keeping the saved login credentials. Null flags are
+    /// stored as 0 and a null date is stored as NULL.
     /// </summary>
     public async Task AtualizarConfiguracaoAsync(ConfiguracaoDto c, CancellationToken ct = default)
     {
+        var credenciais = await ObterCredenciaisLoginAsync(ct);
         using var conn = _db.CreateConnection();
         await conn.ExecuteAsync(new CommandDefinition("DELETE FROM configuracao_painel"
             , cancellationToken: ct));
@@ -564,6 +565,8 @@ public sealed class PainelRepository : IPainelRepository
             Bkp = c.Bkp ?? 0,
             Homologacao = c.Homologacao ?? 0
         }, cancellationToken: ct));
+        if (credenciais is { } salvas)
+            await SalvarCredenciaisLoginAsync(salvas.Email, salvas.SenhaCriptografada, ct);
     }
 
     // ─── Aditivos ─────────────────────────────────────────────────────
@@ -1001,8 +1004,6 @@ public sealed class PainelRepository : IPainelRepository
         string email, string senhaCriptografada, CancellationToken ct = default)
     {
         using var conn = _db.CreateConnection();
-        // AtualizarConfiguracaoAsync deletes and reinserts configuracao_painel without these
-        // columns, so saved credentials do not survive a configuration update.
         await conn.ExecuteAsync(new CommandDefinition("""
             UPDATE configuracao_painel
             SET login_email = @Email, login_senha_enc = @Senha

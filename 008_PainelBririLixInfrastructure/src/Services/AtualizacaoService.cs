@@ -1,6 +1,8 @@
 using Dapper;
+using Microsoft.Extensions.Options;
 using PainelBririLix.Application.Services;
 using PainelBririLix.Infrastructure.Data;
+using PainelBririLix.Infrastructure.Http;
 using System.Collections.Generic;
 using System.Linq;
 namespace PainelBririLix.Infrastructure.Services
@@ -9,9 +11,10 @@ namespace PainelBririLix.Infrastructure.Services
     {
         private readonly IDbConnectionFactory _db;
         private readonly IResolvedorDiretorios _diretorios;
+        private readonly string _urlDownloads;
 
-        public AtualizacaoService(IDbConnectionFactory db, IResolvedorDiretorios diretorios)
-        { _db = db; _diretorios = diretorios; }
+        public AtualizacaoService(IDbConnectionFactory db, IResolvedorDiretorios diretorios, IOptions<BririLixApiOptions> api)
+        { _db = db; _diretorios = diretorios; _urlDownloads = api.Value.UrlDownloads.TrimEnd('/'); }
 
         public async Task<bool> AtualizacaoEmAndamentoAsync(CancellationToken ct = default)
         {
@@ -32,21 +35,21 @@ namespace PainelBririLix.Infrastructure.Services
             string nomeProduto, string caminhoInstalacao, CancellationToken ct = default)
         {
             var nomeNorm = Application.Helpers.TextoUtil.RemoverAcentos(nomeProduto.Replace(" ", string.Empty)).ToLowerInvariant();
-            if (nomeNorm.Contains("administrativo")) return ("http://downloads.example/downloads/buddyweb/BuddywebAdministrativoUpdate.exe", _diretorios.DiretorioBuddyWeb);
-            if (nomeNorm.Contains("frentedecaixa") || nomeNorm.Contains("frentecaixa")) return ("http://downloads.example/downloads/buddyweb/BuddywebFrenteCaixaUpdate.exe", _diretorios.DiretorioBuddyWeb);
-            if (nomeNorm.Contains("buddywebclient") || nomeNorm.Contains("nf-e")) return ("http://downloads.example/downloads/buddyweb/BuddywebClientUpdate.exe", _diretorios.DiretorioBuddyWeb);
-            if (nomeNorm.Contains("portalrh")) return ("http://downloads.example/downloads/FormulariosUpdate.exe", _diretorios.DiretorioBuddyWin);
+            if (nomeNorm.Contains("administrativo")) return (_urlDownloads + "/downloads/buddyweb/BuddywebAdministrativoUpdate.exe", _diretorios.DiretorioBuddyWeb);
+            if (nomeNorm.Contains("frentedecaixa") || nomeNorm.Contains("frentecaixa")) return (_urlDownloads + "/downloads/buddyweb/BuddywebFrenteCaixaUpdate.exe", _diretorios.DiretorioBuddyWeb);
+            if (nomeNorm.Contains("buddywebclient") || nomeNorm.Contains("nf-e")) return (_urlDownloads + "/downloads/buddyweb/BuddywebClientUpdate.exe", _diretorios.DiretorioBuddyWeb);
+            if (nomeNorm.Contains("portalrh")) return (_urlDownloads + "/downloads/FormulariosUpdate.exe", _diretorios.DiretorioBuddyWin);
             var dirExtracao = _diretorios.ResolverPastaExtracao(caminhoInstalacao);
             var chave = Application.Helpers.TextoUtil.RemoverAcentos(nomeProduto.Split(' ')[0]).ToLowerInvariant();
             using var http = new HttpClient { Timeout = TimeSpan.FromSeconds(30) };
-            var conteudo = await http.GetStringAsync(UrlCatalogoTxt, ct);
+            var conteudo = await http.GetStringAsync(_urlDownloads + UrlCatalogoTxt, ct);
             foreach (var linha in conteudo.Split('\n', StringSplitOptions.RemoveEmptyEntries))
             {
                 var campos = linha.Trim().Split("<*>", StringSplitOptions.None);
                 if (campos.Length > 2 && string.Equals(campos[1].Trim(), "true", StringComparison.OrdinalIgnoreCase)
                     && Application.Helpers.TextoUtil.RemoverAcentos(campos[2]).ToLowerInvariant().Contains(chave))
                 {
-                    return (UrlBaseProdutos + campos[2].Trim(), dirExtracao);
+                    return (_urlDownloads + UrlBaseProdutos + campos[2].Trim(), dirExtracao);
                 }
             }
             throw new InvalidOperationException($"Produto '{nomeProduto}' não encontrado no catálogo de downloads.");
@@ -59,8 +62,8 @@ namespace PainelBririLix.Infrastructure.Services
                 || n.Contains("buddywebclient") || n.Contains("nf-e") || n.Contains("portalrh");
         }
 
-        private const string UrlBaseProdutos = "http://downloads.example/downloads/";
-        private const string UrlCatalogoTxt = "http://downloads.example/downloads.txt";
+        private const string UrlBaseProdutos = "/downloads/";
+        private const string UrlCatalogoTxt = "/downloads.txt";
     
         public async Task BaixarArquivoAsync(string url, string arquivoDestino, IProgress<int> progresso, CancellationToken ct = default)
         {

@@ -404,6 +404,7 @@ public static class ApplicationHost
             if (resultado.Sucesso)
             {
                 Log.Information("[REATIVACAO] Novo serial ativado com sucesso.");
+                await validacao.SalvarSerialInstalacaoAsync(sessao.Fingerprint, janela.Serial);
                 return true;
             }
 

@@ -275,7 +275,7 @@ public sealed partial class LoginViewModel : ObservableObject
         _sessao.WorkstationId = idWorkstation;
 
         // Credentials are remembered or cleared only after every check has passed. A failed login
-        // leaves earlier saved credentials as they were.
+        // leaves earlier saved credentials as they were: the login's sync keeps them.
         if (LembrarSenha)
             await _validacoes.SalvarCredenciaisLembrarAsync(Email, Senha);
         else
