@@ -174,7 +174,7 @@ Public Class Produto
             Return Me._quantidadeEmpresas
         End Get
         Set(value As Integer?)
-            Me._quantidadeEmpresas = 0
+            Me._quantidadeEmpresas = If(value, 0)
         End Set
     End Property
 

@@ -18,8 +18,8 @@ Public Class APIConector
       System.Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12
       Using client As New HttpClient()
         'Deve ser informado ao cliente como fica a estrutura do json de retorno'
-        Dim JsonContent As New StringContent(String.Empty, Encoding.UTF8, "application/json")
-        Using Response As HttpResponseMessage = client.PostAsync("http://localhost:3001/authDia", JsonContent).Result
+        Dim JsonContent As New StringContent(CStr(jsonDadosUsuario), Encoding.UTF8, "application/json")
+        Using Response As HttpResponseMessage = client.PostAsync(conectorExterno, JsonContent).Result
           ContentFromResponse = Response.Content.ReadAsStringAsync.Result()
           isSuccessStatusCode = Response.IsSuccessStatusCode
         End Using

@@ -44,7 +44,7 @@ Public Class AtualizaBancosAPI
       Using client As New HttpClient()
         Dim ConteudoJson As New StringContent(jsonDados, Encoding.UTF8, "application/json")
         client.DefaultRequestHeaders.Add("AccessToken", GeraHashAuthorization())
-        Using Response As HttpResponseMessage = client.PostAsync(_conectorExternoAPI.BancoLista, ConteudoJson).Result
+        Using Response As HttpResponseMessage = client.PostAsync(conectorExterno, ConteudoJson).Result
           ContentFromResponse = Response.Content.ReadAsStringAsync.Result()
           isSuccessStatusCode = Response.IsSuccessStatusCode
         End Using

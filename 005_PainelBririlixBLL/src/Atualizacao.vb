@@ -187,6 +187,7 @@ Public Class Atualizacao
             Await Task.Run(Sub()
                                Using procFilho = Process.Start(startInfoFilho)
                                    procFilho.WaitForExit()
+                                   If procFilho.ExitCode <> 0 Then Throw New Exception($"A atualização da estrutura terminou com o código {procFilho.ExitCode}.")
                                End Using
                            End Sub)
 

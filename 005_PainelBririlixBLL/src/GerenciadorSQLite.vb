@@ -174,7 +174,7 @@ Public Class GerenciadorSQLite
 
             newRow("cnpj_cliente") = .CnpjCliente
             newRow("data_ultimo_acesso") = .DataUltimoAcesso
-            newRow("cnpj_cliente") = .CnpjCliente
+            newRow("tipo_instalacao") = .TipoInstalacao
             newRow("opt") = .opt
             newRow("remoto") = .remoto
             newRow("vacum") = .vacum

@@ -35,7 +35,8 @@ Public Class ValidaRegOcx
                     For Each subKeyName In subKeyNames
                         Using subKey As RegistryKey = key.OpenSubKey(subKeyName)
                             If subKey IsNot Nothing Then
-                                Dim displayName = TryCast(subKey.GetValue("DisplayName"), String)
+                                ' Installer products keep DisplayName one level down, under InstallProperties.
+                                Dim displayName = TryCast(If(subKey.GetValue("DisplayName"), subKey.OpenSubKey("InstallProperties")?.GetValue("DisplayName")), String)
                                 If Not String.IsNullOrEmpty(displayName) AndAlso displayName.Contains(programName) Then
                                     Return True
                                 End If
@@ -79,9 +80,11 @@ Public Class ValidaRegOcx
             }
 
             Try
-                Process.Start(processo)
-            Catch ex As System.ComponentModel.Win32Exception
+                Process.Start(processo)?.Dispose()
+            Catch ex As System.ComponentModel.Win32Exception When ex.NativeErrorCode = 1223
                 Console.WriteLine("Ação cancelada pelo usuário.")
+            Catch ex As Exception
+                XtraMessageBox.Show($"Não foi possível iniciar o instalador do RegOcx: {ex.Message}", "Painel BririLix", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
         End If
     End Sub

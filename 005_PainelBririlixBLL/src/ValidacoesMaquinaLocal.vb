@@ -35,7 +35,7 @@ Public Class ValidacoesMaquinaLocal
         Return False
     End Function
     Public Function VerificaProdutoInstaladoNoDiretorio(nomeProduto As String) As Boolean
-        Dim produtoNome = _appContext.Instalacao.NomeProduto.Trim
+        Dim produtoNome = nomeProduto.Trim
         ' Expects <DiretorioBuddyWin>\<name>\<name>.exe. For example, "Folha" gives
         ' ...\Folha\Folha.exe.
         Dim caminhoExecutavel = Path.Combine(_appContext.DiretorioBuddyWin, produtoNome, $"{produtoNome}.exe")

@@ -45,7 +45,7 @@ Public Class DbManager
             connection.Open()
             Return connection
         Catch ex As Exception
-            Throw New Exception("Falha ao abrir a conexão com o banco de dados.")
+            Throw New Exception("Falha ao abrir a conexão com o banco de dados.", ex)
         End Try
 
     End Function

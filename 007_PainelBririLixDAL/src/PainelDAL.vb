@@ -475,12 +475,11 @@ New With {
     End Sub
 
     ''' <summary>
-    ''' Any menu_key and produto pair found more than once across both tables is deleted from
-    ''' both tables completely, not cut down to one row. This holds whether the pair is twice in
-    ''' one table or once in each. For example, one row in aditivo_contratado and one in
-    ''' aditivo_nao_contratado for the same pair leaves zero rows. Pairs with a NULL column are
-    ''' grouped here, but the equality test in the DELETE never matches NULL, so those rows
-    ''' stay.
+    ''' Any menu_key and produto pair found more than once across both tables is cut down to one
+    ''' row: the first of aditivo_contratado, or of aditivo_nao_contratado when the pair is only
+    ''' there. For example, one row in aditivo_contratado and one in aditivo_nao_contratado for
+    ''' the same pair leaves the aditivo_contratado row. Pairs with a NULL column are grouped
+    ''' here, but the equality test in the DELETE never matches NULL, so those rows stay.
     ''' </summary>
     Public Sub RemoveAditivosDuplicados()
         Dim consultaDuplicados = "SELECT menu_key, produto FROM (" &
@@ -495,13 +494,16 @@ New With {
             Dim duplicados = conn.Query(Of (String, String))(consultaDuplicados, buffered:=True).ToList()
 
             For Each duplicado In duplicados
+                Dim mantido As Long? = Nothing
                 ' These table names are fixed literals, so they go into the SQL without
                 ' IdentificadorTabela.
                 For Each tabela In New String() {"aditivo_contratado", "aditivo_nao_contratado"}
+                    Dim manter = If(mantido.HasValue, Nothing, conn.ExecuteScalar(Of Long?)($"SELECT MIN(id) FROM {tabela} WHERE menu_key = @menuKey AND produto = @produto", New With {.menuKey = duplicado.Item1, .produto = duplicado.Item2}))
                     conn.Execute(
-                    $"DELETE FROM {tabela} WHERE menu_key = @menuKey AND produto = @produto",
-                    New With {.menuKey = duplicado.Item1, .produto = duplicado.Item2}
+                    $"DELETE FROM {tabela} WHERE menu_key = @menuKey AND produto = @produto AND id IS NOT @manter",
+                    New With {.menuKey = duplicado.Item1, .produto = duplicado.Item2, .manter = manter}
                 )
+                    mantido = If(mantido, manter)
                 Next
             Next
         End Using

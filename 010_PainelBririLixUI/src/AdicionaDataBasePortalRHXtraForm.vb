@@ -39,7 +39,7 @@ Public Class AdicionaDataBasePortalRHXtraForm
 
     Private Sub CarregaTela()
         ComboBoxEditTipoConexao.Properties.Items.Add(New ComboBoxItem("PostgreSQL", 0))
-        ComboBoxEditTipoConexao.Properties.Items.Add(New ComboBoxItem("Microsoft Access", "access"))
+        ComboBoxEditTipoConexao.Properties.Items.Add(New ComboBoxItem("Microsoft Access", 2))
         ComboBoxEditTipoConexao.Properties.Items.Add(New ComboBoxItem(TestarDriverANSI.RetornaDriverPostgreSQL16, 1))
         ComboBoxEditTipoConexao.SelectedIndex = 2
         Dim conexaoPortalRH = Conexao.BuscaConexaoPortalRH()
@@ -83,7 +83,7 @@ Public Class AdicionaDataBasePortalRHXtraForm
             .usuarioOrigem = TextEditusuarioOrigem.Text,
             .senhaOrigem = TextEditSenhaOrigem.Text,
             .bancoDadosOrigem = ComboBoxEditBancoOrigem.Text,
-            .tipoConexaoOrigem = 1,
+            .tipoConexaoOrigem = CInt(CType(ComboBoxEditTipoConexao.SelectedItem, ComboBoxItem).Value),
             .servidorDestino = TextEditServidorDestino.Text,
             .portaDestino = TextEditPortaDestino.Text,
             .usuarioDestino = TextEditUsuarioDestino.Text,

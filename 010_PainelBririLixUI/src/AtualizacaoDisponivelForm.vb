@@ -148,9 +148,16 @@ Public Class AtualizacaoDisponivelForm
         ' mandatory form and the exit stalls.
         _lancandoAtualizador = True
 
-        Process.Start(New ProcessStartInfo(caminhoAtualizador, args) With {
-            .UseShellExecute = True
-        })
+        Try
+            Process.Start(New ProcessStartInfo(caminhoAtualizador, args) With {
+                .UseShellExecute = True
+            })
+        Catch ex As Exception
+            ' Not launched: a mandatory form must stay open again.
+            _lancandoAtualizador = False
+            GDMessageBox.Show($"Não foi possível iniciar o atualizador:{Environment.NewLine}{ex.Message}", "Atualização", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return
+        End Try
 
         Application.Exit()
     End Sub

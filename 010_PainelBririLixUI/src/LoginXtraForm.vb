@@ -21,8 +21,6 @@ Public Class LoginXtraForm
 
         ' Esta chamada é exigida pelo designer.
         InitializeComponent()
-        EmailTextEdit.Text = "suporte@empresa.example"
-        SenhaTextEdit.Text = "<SENHA>"
     End Sub
 
 
@@ -104,7 +102,7 @@ Public Class LoginXtraForm
         SplashScreenManager.ShowForm(Me, GetType(ValidacaoSplashScreen))
     End Sub
 
-    Private Sub LoginXtraForm_FontChanged(sender As Object, e As EventArgs) Handles Me.FontChanged
+    Private Sub LoginXtraForm_FormClosed(sender As Object, e As EventArgs) Handles Me.FormClosed
         Application.Exit()
     End Sub
 

@@ -182,6 +182,8 @@ Public Class ReleaseNotesForm
                     .Size = New Size(pnlItem.Width, 1),
                     .BackColor = CorSeparador
                 })
+                ' Added last, it would sit behind the label.
+                pnlItem.Controls(pnlItem.Controls.Count - 1).BringToFront()
             End If
 
             pnlLista.Controls.Add(pnlItem)

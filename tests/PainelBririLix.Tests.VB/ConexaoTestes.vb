@@ -83,6 +83,25 @@ Public Class ConexaoTestes
     End Sub
 
     <Fact>
+    Public Sub AtualizacaoComErroNaEstruturaNaoEConcluida()
+        Assert.True(New Validacao().ValidaUsuarioAPI("contato@escritorioexemplo.com.br", "exemplo123").Sucesso)
+        Dim pasta = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName
+        Dim executavel = Path.Combine(pasta, "Falha.exe")
+        File.WriteAllText(executavel, "#!/bin/sh" & vbLf & "exit 3" & vbLf)
+        Process.Start("chmod", $"+x ""{executavel}""").WaitForExit()
+        Dim atualizacao As New Atualizacao(), etapas As New List(Of String)
+        AddHandler atualizacao.ProgressoAtualizado, Sub(nome, progresso, etapa) etapas.Add(etapa)
+        Dim produto As New Produto With {.Nome = "Escrita Fiscal", .executavel = executavel, .bancoAtualizacao = NovaConexao("Matriz", "contabil"),
+            .urlDownloadProduto = Configuration.ConfigurationManager.AppSettings("UrlApiBririLix") & "/downloads/EscritaFiscal.zip", .pastaDestinoDownload = pasta & ".zip", .pastaDestinoExtrair = pasta}
+
+        Dim erro = Assert.Throws(Of AggregateException)(Sub() Task.Run(Function() atualizacao.DownloadEAtualizarProgresso(produto)).Wait())
+        Assert.Contains("código 3", erro.InnerException.Message)
+        Assert.DoesNotContain("Atualização concluída!", etapas)
+        Directory.Delete(pasta, True)
+        File.Delete(pasta & ".zip")
+    End Sub
+
+    <Fact>
     Public Sub ExtracaoDoPacoteComProgresso()
         Dim pasta = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
         Dim pacote = pasta & ".zip"

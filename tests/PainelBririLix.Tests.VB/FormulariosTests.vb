@@ -200,6 +200,16 @@ Public Class FormulariosTests
             form.Close()
             Assert.True(form.Visible)
 
+            ' Um atualizador que não inicia é avisado, e a tela obrigatória continua sem fechar.
+            File.WriteAllText(atualizador, "sem permissão de execução")
+            Using caixas As New Modais("OK")
+                Clicar(form, "Atualizar agora")
+                Assert.StartsWith("Não foi possível iniciar o atualizador", caixas.Mensagens.Single())
+            End Using
+            form.Close()
+            Assert.True(form.Visible)
+            CopiarExecutavel(atualizador)
+
             Clicar(form, "Atualizar agora")
             Esperar(Function() File.Exists(registro) AndAlso File.ReadAllText(registro).Contains("config_agente="))
             Assert.Contains("argumentos=--versao 2.1.0 --url http://localhost:3001/downloads/PainelBririLix.zip --tipo OBRIGATORIA --uuid u-1", File.ReadAllText(registro))
@@ -299,12 +309,13 @@ Public Class FormulariosTests
         Using form = Mostrar(New AdicionaDataBasePortalRHXtraForm())
             Assert.Equal({"srv1", "5433", "u1", "folha", "srv2", "portal"}, {"TextEditServidorOrigem", "TextEditPortalOrigem", "TextEditusuarioOrigem", "ComboBoxEditBancoOrigem", "TextEditServidorDestino", "ComboBoxEditBancoDestino"}.Select(Function(n) Campo(Of Control)(form, n).Text))
             Preencher(form, "TextEditServidorDestino", "srv3", "TextEditSenhaDestino", "s3")
+            Campo(Of ComboBoxEdit)(form, "ComboBoxEditTipoConexao").SelectedIndex = 0
             Clicar(form, "okSimpleButton")
             Assert.False(form.Visible)
         End Using
         For Each arquivo In _formularios
             Assert.Equal({"|conexao=ORIGEM|server=srv1|porta=5433|usuario=u1|senha=s1|bancodados=folha",
-                          "|conexao=DESTINO|server=srv3|porta=5434|usuario=u2|senha=s3|bancodados=portal|driver=1"}, File.ReadAllLines(arquivo))
+                          "|conexao=DESTINO|server=srv3|porta=5434|usuario=u2|senha=s3|bancodados=portal|driver=0"}, File.ReadAllLines(arquivo))
         Next
     End Sub
 

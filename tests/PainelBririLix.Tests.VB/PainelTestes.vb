@@ -57,6 +57,11 @@ Public Class PainelTestes
         Dim paineis = Application.OpenForms.OfType(Of PainelBririLixModernXtraForm)().Count()
         Dim login As New LoginXtraForm(IdProcessador, IdPlacaMae)
         login.Show()
+        Assert.Equal({"", ""}, {login.EmailTextEdit.Text, login.SenhaTextEdit.Text})
+        Assert.False(login.EnviarSimpleButton.Enabled)
+        ' Outra fonte (tema, escala) só redesenha o formulário.
+        login.Font = New Drawing.Font(login.Font.FontFamily, login.Font.Size + 2)
+        Assert.True(login.Visible)
         login.EmailTextEdit.Text = Email
         login.SenhaTextEdit.Text = "errada"
         login.EnviarSimpleButton.PerformClick()
@@ -73,6 +78,7 @@ Public Class PainelTestes
     <Fact>
     Public Sub CliqueNoProdutoIniciaOExecutavelMapeadoOuAvisaQueEleNaoExiste()
         Dim painel = Entrar(New LoginXtraForm(IdProcessador, IdPlacaMae))
+        Assert.True(New ValidacoesMaquinaLocal().VerificaProdutoInstaladoNoDiretorio("EscritaFiscal"))
 
         Cartao(painel, "Escrita Fiscal").PerformClick()
         Dim registro = Path.Combine(_pastaEscrita, "execucoes.txt")

@@ -30,6 +30,7 @@ Public Class ValidacaoTestes
         atualiza.CarregaDados()
         Dim cliente = GDContext.Instancia.Cliente
         Assert.Equal("Escrita Fiscal", cliente.ProdutosContratados(0).Nome)
+        Assert.Equal(25, cliente.ProdutosContratados(0).QuantidadeEmpresas)
         Assert.Equal("BL-0101", cliente.numeroSerie)
         Assert.Equal(Date.Today, cliente.Configuracao(0).DataUltimoAcesso.Date)
     End Sub
@@ -43,6 +44,37 @@ Public Class ValidacaoTestes
 
         Assert.False(resultado.Sucesso)
         Assert.Equal(mensagem, resultado.Mensagem)
+    End Sub
+
+    <Fact>
+    Public Sub AditivoRepetidoNasDuasTabelasFicaUmaVez()
+        Assert.True(New Validacao().ValidaUsuarioAPI(Email, Senha).Sucesso)
+        Ambiente.Consulta(Of Integer)("INSERT INTO aditivo_nao_contratado (nome_aditivo, produto, menu_key, situacao, codigo_produto) SELECT nome_aditivo, produto, menu_key, situacao, codigo_produto FROM aditivo_contratado")
+
+        Call New PainelBririLix.DAL.PainelDAL().RemoveAditivosDuplicados()
+
+        Assert.Equal(1, Ambiente.Consulta(Of Integer)("SELECT COUNT(*) FROM aditivo_contratado"))
+        Assert.Equal(1, Ambiente.Consulta(Of Integer)("SELECT COUNT(*) FROM aditivo_nao_contratado"))
+    End Sub
+
+    <Fact>
+    Public Sub APIConectorPostaOsDadosNoEnderecoDado()
+        Dim resposta As (String, String)
+        Using New FormulariosTests.Modais(Sub(caixa) caixa.Close(), GetType(Windows.Forms.Form))
+            resposta = New APIConector().PostAPI($"{{""login"":""{Email}"",""senha"":""{Senha}""}}", Configuration.ConfigurationManager.AppSettings("UrlApiBririLix") & "/auth")
+        End Using
+
+        Assert.Equal("True", resposta.Item1)
+        Assert.Contains(Cnpj, resposta.Item2)
+    End Sub
+
+    <Fact>
+    Public Sub ConfiguracaoNoDataTableGuardaOTipoDeInstalacao()
+        Dim gerenciador As New GerenciadorSQLite()
+        Dim tabela = gerenciador.CriarConfiguracaoDataTable()
+        gerenciador.AdicionarConfiguracaoAoDataTable(New Configuracao With {.CnpjCliente = Cnpj, .TipoInstalacao = "SERVIDOR"}, tabela)
+
+        Assert.Equal({Cnpj, "SERVIDOR"}, {tabela.Rows(0)("cnpj_cliente"), tabela.Rows(0)("tipo_instalacao")})
     End Sub
 
     <Fact>

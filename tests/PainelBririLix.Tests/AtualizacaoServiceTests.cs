@@ -23,9 +23,9 @@ public class AtualizacaoServiceTests
         using var b = await BancoTemp.CriarAsync();
         var (servico, dirs) = Criar(b);
 
-        Assert.Equal(("http://downloads.example/downloads/buddyweb/BuddywebFrenteCaixaUpdate.exe", dirs.DiretorioBuddyWeb),
+        Assert.Equal(("https://downloads.example/downloads/buddyweb/BuddywebFrenteCaixaUpdate.exe", dirs.DiretorioBuddyWeb),
             await servico.ResolverUrlDownloadAsync("Frente de Caixa", null));
-        Assert.Equal(("http://downloads.example/downloads/FormulariosUpdate.exe", dirs.DiretorioBuddyWin),
+        Assert.Equal(("https://downloads.example/downloads/FormulariosUpdate.exe", dirs.DiretorioBuddyWin),
             await servico.ResolverUrlDownloadAsync("Portal RH", "C:\\BririLix\\BuddyWeb"));
         Assert.True(servico.EhProdutoTratamentoEspecial("BuddyWeb Administrativo"));
         Assert.False(servico.EhProdutoTratamentoEspecial("Escrita Fiscal"));
@@ -119,6 +119,16 @@ public class AtualizacaoServiceTests
         await ((IAtualizacaoService)servico).BaixarArquivoAsync($"http://localhost:{porta}/downloads/pacote.exe", destino + "2", null);
         Assert.Equal(conteudo.Length, new FileInfo(destino + "2").Length);
         await servidor;
+    }
+
+    [Fact]
+    public async Task BaixarArquivo_RecusaHttpForaDeLoopbackSemRequisicao()
+    {
+        using var b = await BancoTemp.CriarAsync();
+        var (servico, _) = Criar(b);
+        var destino = Path.Combine(b.Pasta, "x.exe");
+        await Assert.ThrowsAsync<InvalidOperationException>(() => servico.BaixarArquivoAsync("http://downloads.example/x.exe", destino, null!));
+        Assert.False(File.Exists(destino));
     }
 
     [Fact]

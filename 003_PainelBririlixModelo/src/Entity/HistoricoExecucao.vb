@@ -37,8 +37,8 @@ Public Class HistoricoExecucao
     Public Property StatusEnum As StatusExecucao
         Get
             ' Enum.Parse throws on the default empty Status or on any text that is not a
-            ' StatusExecucao name. Matching is case-sensitive.
-            Return CType([Enum].Parse(GetType(StatusExecucao), Status), StatusExecucao)
+            ' StatusExecucao name. Matching ignores case.
+            Return CType([Enum].Parse(GetType(StatusExecucao), Status, True), StatusExecucao)
         End Get
         Set(value As StatusExecucao)
             Status = value.ToString()

@@ -8,7 +8,7 @@ public sealed class BririLixApiOptions
     public string BaseUrl { get; set; } = "http://localhost:3001";
 
     /// <summary>Endereço do servidor de downloads: o catálogo downloads.txt e os pacotes dos produtos.</summary>
-    public string UrlDownloads { get; set; } = "http://downloads.example";
+    public string UrlDownloads { get; set; } = "https://downloads.example";
 
     internal HttpClient CriarHttpClient() => new() { BaseAddress = new Uri(BaseUrl.TrimEnd('/') + "/") };
 }

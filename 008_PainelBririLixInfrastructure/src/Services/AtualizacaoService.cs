@@ -42,7 +42,7 @@ namespace PainelBririLix.Infrastructure.Services
             var dirExtracao = _diretorios.ResolverPastaExtracao(caminhoInstalacao);
             var chave = Application.Helpers.TextoUtil.RemoverAcentos(nomeProduto.Split(' ')[0]).ToLowerInvariant();
             using var http = new HttpClient { Timeout = TimeSpan.FromSeconds(30) };
-            var conteudo = await http.GetStringAsync(_urlDownloads + UrlCatalogoTxt, ct);
+            var conteudo = await http.GetStringAsync(ExigirHttps(_urlDownloads + UrlCatalogoTxt), ct);
             foreach (var linha in conteudo.Split('\n', StringSplitOptions.RemoveEmptyEntries))
             {
                 var campos = linha.Trim().Split("<*>", StringSplitOptions.None);
@@ -64,11 +64,16 @@ namespace PainelBririLix.Infrastructure.Services
 
         private const string UrlBaseProdutos = "/downloads/";
         private const string UrlCatalogoTxt = "/downloads.txt";
+
+        // O catálogo e os pacotes vêm sem hash: HTTP puro só é aceito em loopback (a API local).
+        private static string ExigirHttps(string url) =>
+            Uri.TryCreate(url, UriKind.Absolute, out var uri) && uri.Scheme == Uri.UriSchemeHttp && !uri.IsLoopback
+                ? throw new InvalidOperationException($"Endereço de download sem HTTPS recusado: {url}") : url;
     
         public async Task BaixarArquivoAsync(string url, string arquivoDestino, IProgress<int> progresso, CancellationToken ct = default)
         {
             using var http = new HttpClient { Timeout = TimeSpan.FromMinutes(60) };
-            using var response = await http.GetAsync(url, HttpCompletionOption.ResponseHeadersRead, ct);
+            using var response = await http.GetAsync(ExigirHttps(url), HttpCompletionOption.ResponseHeadersRead, ct);
             response.EnsureSuccessStatusCode();
             var totalBytes = response.Content.Headers.ContentLength ?? 0;
             await using var stream = await response.Content.ReadAsStreamAsync(ct);

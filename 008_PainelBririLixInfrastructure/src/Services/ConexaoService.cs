@@ -104,9 +104,8 @@ namespace PainelBririLix.Infrastructure.Services
 
         private static void GravarArquivo(string caminho, string conteudo)
         {
-            try { Directory.CreateDirectory(Path.GetDirectoryName(caminho)!);
-                  File.WriteAllText(caminho, conteudo, System.Text.Encoding.UTF8); }
-            catch { }
+            Directory.CreateDirectory(Path.GetDirectoryName(caminho)!);
+            File.WriteAllText(caminho, conteudo, System.Text.Encoding.UTF8);
         }
 
         private static Dictionary<string, string> ParsePipe(string linha)

@@ -113,7 +113,8 @@ internal sealed class MapeadorRedeService
         return resultado switch
         {
             0     => (true,  0,        null), // mapeado com sucesso
-            85    => (true,  0,        null), // já atribuída nesta sessão — ok
+            85 when EncontrarDriveMapeado(uncPath) == resource.lpLocalName
+                  => (true,  0,        null), // já atribuída a este compartilhamento — ok
             _     => (false, resultado, DescricaoErro(resultado)),
         };
     }
@@ -126,6 +127,7 @@ internal sealed class MapeadorRedeService
         5    => "Acesso negado. O servidor exige autenticação.",
         53   => "Servidor não encontrado. Verifique se ele está ligado e acessível na rede.",
         67   => "Nome de compartilhamento inválido.",
+        85   => "A letra de drive já está em uso por outro recurso.",
         86   => "Senha incorreta.",
         1219 => "Conflito de sessão. Feche outras conexões com este servidor e tente novamente.",
         1222 => "Nenhuma rede disponível. Verifique sua conexão.",

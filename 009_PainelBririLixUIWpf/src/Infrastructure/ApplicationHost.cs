@@ -293,6 +293,7 @@ public static class ApplicationHost
         splash.AtualizarProgresso(10, "Verificando workstation…");
 
         var workstationId = await validacao.ObterIdWorkstationAsync();
+        var eraNova = workstationId == 0; // lido antes do registro, que troca o id
         string? serialObtido = null;
         Log.Debug("[WORKSTATION] Id local={Id}.", workstationId);
 
@@ -346,7 +347,7 @@ public static class ApplicationHost
             Log.Warning("[WORKSTATION] Acesso não liberado — id={Id}.", workstationId);
             splash.Close();
             loginView?.Close();
-            MostrarAguardandoLiberacao(eraNova: workstationId == 0, app);
+            MostrarAguardandoLiberacao(eraNova, app);
             return;
         }
 

@@ -125,17 +125,19 @@ public partial class AdicionarConexaoPortalRHWindow : Window
             var bancos = await ListarBancosAsync(builder.ConnectionString);
 
             // Clearing drops the single saved name that PopularPainel added, so after a test the
-            // list holds only what the server returned.
+            // list holds only what the server returned; the selected name is kept to reselect it.
+            var selecionado = bancoDadosBox.SelectedItem as string;
             bancoDadosBox.Items.Clear();
             foreach (var b in bancos)
                 bancoDadosBox.Items.Add(b);
 
             // With zero databases the combo keeps its previous enabled state and is left empty,
-            // yet the status still reports success.
+            // yet the status still reports success. Otherwise the previous selection stays when
+            // the server lists it, else the first database is selected.
             if (bancoDadosBox.Items.Count > 0)
             {
                 bancoDadosBox.IsEnabled = true;
-                bancoDadosBox.SelectedIndex = 0;
+                bancoDadosBox.SelectedIndex = Math.Max(0, bancos.IndexOf(selecionado ?? string.Empty));
             }
 
             // Reached only when the connection opened and the query finished; any exception,

@@ -63,7 +63,7 @@ public partial class LoginWindow : Window
         if (e.Key == Key.Enter && EnviarButton.IsEnabled)
         {
             e.Handled = true;
-            // The task is discarded, so an exception from the service is not observed here.
+            // The task is discarded; EnviarAsync shows any exception from the service itself.
             _ = EnviarAsync();
         }
     }
@@ -88,6 +88,10 @@ public partial class LoginWindow : Window
                 await ExecutarResetSenhaAsync();
             else
                 await ExecutarLoginAsync();
+        }
+        catch (Exception ex)
+        {
+            ExibirErro(ex.Message);
         }
         finally
         {
