@@ -72,7 +72,7 @@ Public Class Ambiente
         If File.Exists(caminho) Then File.Delete(caminho)
         Using conn As New SQLiteConnection($"Data Source={caminho};Version=3;")
             conn.Open()
-            conn.Execute(File.ReadAllText(Path.Combine(Raiz, "008_PainelBririLixInfrastructure", "src", "Data", "coff.sql")))
+            conn.Execute(File.ReadAllText(Path.Combine(Raiz, "src", "PainelBririLix.Infrastructure", "Data", "coff.sql")))
         End Using
         With GDContext.Instancia
             .DiretorioDoBanco = caminho

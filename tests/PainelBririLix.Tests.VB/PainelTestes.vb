@@ -7,7 +7,7 @@ Imports PainelBririLix.UI
 Imports Xunit
 
 ''' <summary>
-''' O painel WinForms (010) como o programa o junta: a decisão do início, o login, o painel
+''' O painel WinForms como o programa o junta: a decisão do início, o login, o painel
 ''' principal e a abertura dos produtos, contra o stand-in da API e o do executável do produto.
 ''' </summary>
 <Collection("Painel")>

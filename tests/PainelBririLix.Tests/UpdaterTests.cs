@@ -10,8 +10,8 @@ using Xunit;
 namespace PainelBririLix.Tests
 {
     /// <summary>
-    /// Os dois programas que o painel lança: atualizador.exe (001), rodado com dotnet, e
-    /// NewRegOcx.exe (011), rodado com mono e o substituto do regsvr32 de stubs/ no PATH.
+    /// Os dois programas que o painel lança: atualizador.exe, rodado com dotnet, e
+    /// NewRegOcx.exe, rodado com mono e o substituto do regsvr32 de stubs/ no PATH.
     /// </summary>
     public class UpdaterTests : IDisposable
     {
@@ -65,7 +65,7 @@ namespace PainelBririLix.Tests
             string configuracao = new DirectoryInfo(AppContext.BaseDirectory).Parent!.Name;
             string instalador = Path.Combine(_pasta, "RegOcx");
             Directory.CreateDirectory(Path.Combine(instalador, "regocx"));
-            File.Copy(Path.Combine(Raiz, "011_part", "src", "bin", configuracao, "net48", "NewRegOcx.exe"),
+            File.Copy(Path.Combine(Raiz, "src", "NewRegOcx", "bin", configuracao, "net48", "NewRegOcx.exe"),
                 Path.Combine(instalador, "NewRegOcx.exe"));
             foreach (string nome in new[] { "biblioteca.dll", "controle.OCX", "controle.dep", "leia.txt" })
                 File.WriteAllText(Path.Combine(instalador, "regocx", nome), nome);

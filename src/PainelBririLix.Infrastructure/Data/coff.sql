@@ -1,4 +1,4 @@
--- Schema of coff.dat, the local SQLite database that the C# panel (008) and the VB panel (007) share.
+-- Schema of coff.dat, the local SQLite database that the C# panel (PainelBririLix.Infrastructure) and the VB panel (PainelBririLix.DAL) share.
 -- The union of the tables and columns both stacks read and write. Every statement is idempotent,
 -- so it can run on a new file or on an existing one.
 
