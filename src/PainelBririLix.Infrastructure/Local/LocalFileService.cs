@@ -30,10 +30,10 @@ namespace PainelBririLix.Infrastructure.Local
 
         public (bool ExisteBanco, string CaminhoEncontrado) VerificarBancoDados()
         {
-            string dirExe = _diretorios.CaminhoBancoDados;
+            string caminhoBanco = _diretorios.CaminhoBancoDados;
             // The path is returned only when the file exists; otherwise the caller gets an empty
             // string, never null.
-            return _fs.Existe(dirExe) ? (true, dirExe) : (false, string.Empty);
+            return _fs.Existe(caminhoBanco) ? (true, caminhoBanco) : (false, string.Empty);
         }
 
         public bool ProdutoInstaladoNoDiretorio(string nomeProduto)

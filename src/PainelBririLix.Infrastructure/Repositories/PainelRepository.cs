@@ -400,7 +400,7 @@ public sealed class PainelRepository : IPainelRepository
 
     // ─── Produtos ─────────────────────────────────────────────────────
 
-    public async Task<System.Collections.Generic.List<ProdutoSerialDto>> ObterSeriaisAsync(CancellationToken ct = default)
+    public async Task<List<ProdutoSerialDto>> ObterSeriaisAsync(CancellationToken ct = default)
     {
         using var conn = _db.CreateConnection();
         var rows = await conn.QueryAsync<ProdutoSerialDto>(
@@ -675,7 +675,7 @@ public sealed class PainelRepository : IPainelRepository
         return count > 0;
     }
 
-    public async Task<System.Collections.Generic.List<string>> BuscarNomesFavoritosAsync(int workstationId, CancellationToken ct = default)
+    public async Task<List<string>> BuscarNomesFavoritosAsync(int workstationId, CancellationToken ct = default)
     {
         using var conn = _db.CreateConnection();
         var result = await conn.QueryAsync<string>(new CommandDefinition(
@@ -691,7 +691,7 @@ public sealed class PainelRepository : IPainelRepository
     /// inserted per name. A name with no matching contracted product inserts nothing. A name
     /// matching several products inserts one row for each.
     /// </summary>
-    public async Task SalvarFavoritosAsync(int workstationId, System.Collections.Generic.List<string> nomesFavoritos, CancellationToken ct = default)
+    public async Task SalvarFavoritosAsync(int workstationId, List<string> nomesFavoritos, CancellationToken ct = default)
     {
         using var conn = _db.CreateConnection();
         await conn.ExecuteAsync(new CommandDefinition(
@@ -706,7 +706,7 @@ public sealed class PainelRepository : IPainelRepository
         }
     }
 
-    public async Task<System.Collections.Generic.List<WorkstationDto>> ListarWorkstationsAsync(CancellationToken ct = default)
+    public async Task<List<WorkstationDto>> ListarWorkstationsAsync(CancellationToken ct = default)
     {
         using var conn = _db.CreateConnection();
         const string sql = """

@@ -105,7 +105,7 @@ namespace PainelBririLix.Infrastructure.Services
         private static void GravarArquivo(string caminho, string conteudo)
         {
             Directory.CreateDirectory(Path.GetDirectoryName(caminho)!);
-            File.WriteAllText(caminho, conteudo, System.Text.Encoding.UTF8);
+            File.WriteAllText(caminho, conteudo, Encoding.UTF8);
         }
 
         private static Dictionary<string, string> ParsePipe(string linha)
