@@ -1,13 +1,10 @@
 Imports PainelBririlix.Modelo
 Imports GerenciadorExtracao
-Imports GerenciadorConexaoBanco
 Imports System.IO
 Imports System.Text
 Imports System.Environment
 Imports System.Management
 Imports System.Threading.Tasks
-Imports Buddywin
-Imports Extensions
 
 Public Class Atualizacao
     Private ReadOnly _appContext As GDContext
@@ -118,23 +115,23 @@ Public Class Atualizacao
                 Directory.CreateDirectory(pastaDestino)
             End If
 
-            Using streamFilho = Await response.Content.ReadAsStreamAsync()
-                Using fileStreamFilho As New FileStream(produto.pastaDestinoDownload, FileMode.Create, FileAccess.Write, FileShare.None, 81920, True)
-                    Dim filhoBuffer(81920 - 1) As Byte
-                    Dim filhoBytesBaixados As Long = 0, lidoFilho As Integer, ultimoPercentualFilho = -1, percentualFilho As Integer
+            Using stream = Await response.Content.ReadAsStreamAsync()
+                Using fileStream As New FileStream(produto.pastaDestinoDownload, FileMode.Create, FileAccess.Write, FileShare.None, 81920, True)
+                    Dim buffer(81920 - 1) As Byte
+                    Dim bytesBaixados As Long = 0, lido As Integer, ultimoPercentual = -1, percentual As Integer
 
                     While True
-                        lidoFilho = Await streamFilho.ReadAsync(filhoBuffer, 0, filhoBuffer.Length)
-                        If lidoFilho = 0 Then Exit While
+                        lido = Await stream.ReadAsync(buffer, 0, buffer.Length)
+                        If lido = 0 Then Exit While
 
-                        Await fileStreamFilho.WriteAsync(filhoBuffer, 0, lidoFilho)
+                        Await fileStream.WriteAsync(buffer, 0, lido)
 
-                        filhoBytesBaixados += lidoFilho
+                        bytesBaixados += lido
                         If totalBytes > 0 Then
-                            percentualFilho = CInt((filhoBytesBaixados * 100) \ totalBytes)
-                            If percentualFilho <> ultimoPercentualFilho Then
-                                ultimoPercentualFilho = percentualFilho
-                                AtualizarProgresso(produto.Nome, Math.Min(percentualFilho, 99), "DOWNLOAD")
+                            percentual = CInt((bytesBaixados * 100) \ totalBytes)
+                            If percentual <> ultimoPercentual Then
+                                ultimoPercentual = percentual
+                                AtualizarProgresso(produto.Nome, Math.Min(percentual, 99), "DOWNLOAD")
                             End If
                         End If
                     End While
@@ -164,11 +161,11 @@ Public Class Atualizacao
     End Function
     Private Async Function ChamarBuddyWinSilencioso(produto As Modelo.Produto) As Task
         If File.Exists(produto.executavel) Then
-            Dim configFilho As String = Path.Combine(produto.pastaDestinoExtrair, "config_agente.txt")
-            If File.Exists(configFilho) Then File.Delete(configFilho)
-            Dim configTextoFilho As String = $"|server={produto.bancoAtualizacao.servidor}|porta={produto.bancoAtualizacao.porta}|usuario={produto.bancoAtualizacao.dadosConexao(0).usuario}|senha={produto.bancoAtualizacao.dadosConexao(0).senha}|bancodados={produto.bancoAtualizacao.dadosConexao(0).bancoDados}|driver={produto.bancoAtualizacao.tipoConexao.ToString()}"
-            Using swFilho As New StreamWriter(configFilho, False, Encoding.GetEncoding("latin1"))
-                swFilho.Write(configTextoFilho)
+            Dim caminhoConfig As String = Path.Combine(produto.pastaDestinoExtrair, "config_agente.txt")
+            If File.Exists(caminhoConfig) Then File.Delete(caminhoConfig)
+            Dim configTexto As String = $"|server={produto.bancoAtualizacao.servidor}|porta={produto.bancoAtualizacao.porta}|usuario={produto.bancoAtualizacao.dadosConexao(0).usuario}|senha={produto.bancoAtualizacao.dadosConexao(0).senha}|bancodados={produto.bancoAtualizacao.dadosConexao(0).bancoDados}|driver={produto.bancoAtualizacao.tipoConexao.ToString()}"
+            Using escritor As New StreamWriter(caminhoConfig, False, Encoding.GetEncoding("latin1"))
+                escritor.Write(configTexto)
             End Using
             AtualizarProgresso(produto.Nome, 0, "Atualizando estrutura...")
             Dim parametros As String = "/silenciosa/acessopainel"
@@ -177,17 +174,17 @@ Public Class Atualizacao
                 If produto.NoVacuum Then parametros &= "/novacuum"
             End If
 
-            Dim startInfoFilho As New ProcessStartInfo()
-            startInfoFilho.FileName = produto.executavel
-            startInfoFilho.Arguments = parametros
-            startInfoFilho.WindowStyle = ProcessWindowStyle.Hidden
-            startInfoFilho.UseShellExecute = False
-            startInfoFilho.CreateNoWindow = True
+            Dim startInfo As New ProcessStartInfo()
+            startInfo.FileName = produto.executavel
+            startInfo.Arguments = parametros
+            startInfo.WindowStyle = ProcessWindowStyle.Hidden
+            startInfo.UseShellExecute = False
+            startInfo.CreateNoWindow = True
 
             Await Task.Run(Sub()
-                               Using procFilho = Process.Start(startInfoFilho)
-                                   procFilho.WaitForExit()
-                                   If procFilho.ExitCode <> 0 Then Throw New Exception($"A atualização da estrutura terminou com o código {procFilho.ExitCode}.")
+                               Using proc = Process.Start(startInfo)
+                                   proc.WaitForExit()
+                                   If proc.ExitCode <> 0 Then Throw New Exception($"A atualização da estrutura terminou com o código {proc.ExitCode}.")
                                End Using
                            End Sub)
 
