@@ -61,7 +61,7 @@ Public Class GerenciadorSQLite
 
         Return dataTable
     End Function
-    Friend Function CriarConfiguracoesDataTable() As DataTable
+    Friend Function CriarVersaoDataTable() As DataTable
         Dim dataTable As New DataTable()
         With dataTable.Columns
             .Add("id_versao", GetType(String))
@@ -78,9 +78,9 @@ Public Class GerenciadorSQLite
     ''' This takes the table by value, but DataTable is a reference type, so the row still lands
     ''' in the caller's table.
     ''' </summary>
-    Friend Sub AdicionarConfiguracoesAoDataTable(configuracoes As PainelBririlix.Modelo.VersaoPainel, ByVal configuracoesDataTable As DataTable)
-        Dim newRow As DataRow = configuracoesDataTable.NewRow()
-        With configuracoes
+    Friend Sub AdicionarVersaoAoDataTable(versao As PainelBririlix.Modelo.VersaoPainel, ByVal versaoDataTable As DataTable)
+        Dim newRow As DataRow = versaoDataTable.NewRow()
+        With versao
             newRow("id_versao") = .Id
             newRow("versao_painel") = .Versao
             newRow("UUId") = .UUId
@@ -90,7 +90,7 @@ Public Class GerenciadorSQLite
             newRow("versao_atualizada") = 0
         End With
 
-        configuracoesDataTable.Rows.Add(newRow)
+        versaoDataTable.Rows.Add(newRow)
     End Sub
 
     Public Sub AdicionarProdutoAoDataTable(produto As Produto, ByRef dataTable As DataTable)
