@@ -565,9 +565,9 @@ New With {
         End Using
     End Sub
 
-    Public Function ListarWorkstations() As List(Of Global.PainelBririlix.Modelo.PainelBririlix.Modelo.Entity.Workstation)
+    Public Function ListarWorkstations() As List(Of Workstation)
         Using conn = AbrirConexao()
-            Return conn.Query(Of Global.PainelBririlix.Modelo.PainelBririlix.Modelo.Entity.Workstation)(
+            Return conn.Query(Of Workstation)(
                 "SELECT * FROM workstation ORDER BY id").ToList()
         End Using
     End Function

@@ -24,7 +24,7 @@ Public Interface IValidacaoService
     Function WorkstationTemSerialProduto(nomeProduto As String) As Boolean
     Function ValidarSerialParaAbertura(serial As String, nomeProduto As String) As ResultadoValidacao
     Sub SalvarSerialWorkstationProduto(nomeProduto As String, serial As String)
-    Function ListarWorkstations() As List(Of Global.PainelBririlix.Modelo.PainelBririlix.Modelo.Entity.Workstation)
+    Function ListarWorkstations() As List(Of Global.PainelBririlix.Modelo.Entity.Workstation)
     Sub AtualizarWorkstationRotulo(id As Integer, rotulo As String)
     Sub AtualizarWorkstationAdmin(id As Integer, admin As Integer)
 End Interface

@@ -272,7 +272,7 @@ Public Class Validacao
     Public Sub SalvarSerialWorkstationProduto(nomeProduto As String, serial As String) Implements IValidacaoService.SalvarSerialWorkstationProduto
         _painelDAL.SalvarWorkstationProduto(_appContext.WorkstationId, nomeProduto, serial)
     End Sub
-    Public Function ListarWorkstations() As List(Of PainelBririlix.Modelo.PainelBririlix.Modelo.Entity.Workstation) Implements IValidacaoService.ListarWorkstations
+    Public Function ListarWorkstations() As List(Of PainelBririlix.Modelo.Entity.Workstation) Implements IValidacaoService.ListarWorkstations
         Return _painelDAL.ListarWorkstations()
     End Function
     Public Sub AtualizarWorkstationRotulo(id As Integer, rotulo As String) Implements IValidacaoService.AtualizarWorkstationRotulo

@@ -1,7 +1,7 @@
 Imports System.ComponentModel.DataAnnotations
 Imports System.ComponentModel.DataAnnotations.Schema
 
-Namespace PainelBririlix.Modelo.Entity
+Namespace Entity
 <Table("workstation")>
 Public Class Workstation
     ''' <summary>
