@@ -13,8 +13,8 @@ Public Class ConexaoDAL
                 .tipoConexao = c.TipoConexao,
                 .descricao = c.Descricao,
                 .servidor = c.Servidor,
-                .dadosConexao = New List(Of Dadosconexao) From {
-                    New Dadosconexao With {.id = c.Id, .porta = c.Porta, .usuario = c.Usuario, .senha = c.Senha, .bancoDados = c.BancoDados}
+                .dadosConexao = New List(Of DadosConexao) From {
+                    New DadosConexao With {.id = c.Id, .porta = c.Porta, .usuario = c.Usuario, .senha = c.Senha, .bancoDados = c.BancoDados}
                 }
             }).ToList()
         End Using

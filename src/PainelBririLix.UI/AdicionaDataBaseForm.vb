@@ -96,8 +96,8 @@ Public Class AdicionaDataBaseForm
                 .tipoConexao = selectItem.Value,
                 .descricao = DescricaoTextEdit.Text,
                 .servidor = ServidorTextEdit.Text,
-                .dadosConexao = New List(Of Dadosconexao) From {
-                    New Dadosconexao With {
+                .dadosConexao = New List(Of DadosConexao) From {
+                    New DadosConexao With {
                         .porta = PortaTextEdit.Text,
                         .usuario = UsuarioTextEdit.Text,
                         .senha = SenhaTextEdit.Text,

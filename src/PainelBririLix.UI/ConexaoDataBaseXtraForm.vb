@@ -116,7 +116,7 @@ Public Class ConexaoDataBaseXtraForm
         If Not IsNothing(conexaoPortalRH.bancoDadosOrigem) Then
             ' The Portal-RH row is identified elsewhere only by the description "Portal-RH", not
             ' by this id of 1000.
-            listaConexoes.Add(New ModeloConexao() With {.descricao = "Portal-RH", .servidor = conexaoPortalRH.servidorOrigem, .dadosConexao = New List(Of Dadosconexao) From {New Dadosconexao() With {.bancoDados = conexaoPortalRH.bancoDadosOrigem, .porta = conexaoPortalRH.portaOrigem, .senha = conexaoPortalRH.senhaOrigem, .usuario = conexaoPortalRH.usuarioOrigem, .id = 1000}}})
+            listaConexoes.Add(New ModeloConexao() With {.descricao = "Portal-RH", .servidor = conexaoPortalRH.servidorOrigem, .dadosConexao = New List(Of DadosConexao) From {New DadosConexao() With {.bancoDados = conexaoPortalRH.bancoDadosOrigem, .porta = conexaoPortalRH.portaOrigem, .senha = conexaoPortalRH.senhaOrigem, .usuario = conexaoPortalRH.usuarioOrigem, .id = 1000}}})
         End If
 
         ConexaoGridControl.DataSource = Nothing
@@ -254,8 +254,8 @@ Public Class ConexaoDataBaseXtraForm
                 .tipoConexao = view.GetRowCellValue(rowHandle, "tipoConexao"),
                 .descricao = view.GetRowCellValue(rowHandle, "descricao"),
                 .servidor = view.GetRowCellValue(rowHandle, "servidor"),
-                .dadosConexao = New List(Of Dadosconexao) From {
-                    New Dadosconexao() With {
+                .dadosConexao = New List(Of DadosConexao) From {
+                    New DadosConexao() With {
                         .porta = view.GetRowCellValue(rowHandle, "porta"),
                         .usuario = view.GetRowCellValue(rowHandle, "usuario"),
                         .senha = view.GetRowCellValue(rowHandle, "senha"),

@@ -3,7 +3,7 @@ Imports Newtonsoft.Json
 ''' <summary>
 ''' ModeloConexao exposes only its first entry through read-only properties.
 ''' </summary>
-Public Class Dadosconexao
+Public Class DadosConexao
     Public Property id As Integer
     Public Property porta As String
     Public Property usuario As String

@@ -1,7 +1,7 @@
 Imports Newtonsoft.Json
 
 ''' <summary>
-''' Only the first Dadosconexao entry feeds porta, usuario, senha and bancoDados, and these
+''' Only the first DadosConexao entry feeds porta, usuario, senha and bancoDados, and these
 ''' properties ignore any later entries.
 ''' </summary>
 Public Class ModeloConexao
@@ -14,7 +14,7 @@ Public Class ModeloConexao
     ''' Starts as an empty list so the getters can call Count. Setting it to Nothing makes them
     ''' throw.
     ''' </summary>
-    Public Property dadosConexao As List(Of Dadosconexao) = New List(Of Dadosconexao)
+    Public Property dadosConexao As List(Of DadosConexao) = New List(Of DadosConexao)
 
     Public ReadOnly Property porta As String
         Get

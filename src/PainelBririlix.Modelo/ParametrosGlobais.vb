@@ -7,7 +7,7 @@ Imports System.Windows.Forms
 Public Module ParametrosGlobais
     Public Property DiretorioDoBanco As String
     Public Property SerialInstalacao As String
-    Public Property PastaDestivo As String
+    Public Property PastaDestino As String
 
     Public ReadOnly Property DiretorioPainel As String
         Get

@@ -83,7 +83,7 @@ Public Class FormulariosTests
 
     Private Shared Function NovaConexao(descricao As String, banco As String) As ModeloConexao
         Return New ModeloConexao With {.tipoConexao = 1, .descricao = descricao, .servidor = "localhost",
-            .dadosConexao = New List(Of Dadosconexao) From {New Dadosconexao With {.porta = "5432", .usuario = "postgres", .senha = "segredo", .bancoDados = banco}}}
+            .dadosConexao = New List(Of DadosConexao) From {New DadosConexao With {.porta = "5432", .usuario = "postgres", .senha = "segredo", .bancoDados = banco}}}
     End Function
 
     Private Sub EscreverConfigPortalRH()
