@@ -139,8 +139,7 @@ Public Class PainelDAL
             Using conexao = AbrirConexao()
                 ' QueryFirstOrDefault gives Nothing on an empty table, so callers can get
                 ' Nothing here rather than an empty Versao.
-                Dim versao = conexao.QueryFirstOrDefault(Of Versao)("SELECT * FROM versao")
-                Return versao
+                Return conexao.QueryFirstOrDefault(Of Versao)("SELECT * FROM versao")
             End Using
         Catch ex As Exception
             TratarExcecao(ex)
@@ -221,8 +220,7 @@ Public Class PainelDAL
             ' An update counts as pending only while tipo_atualizacao is non-empty, and
             ' LimparVerificacaoPendente sets it back to NULL. Only the four listed columns are
             ' filled; other Versao properties keep their defaults.
-            Dim pendente = conn.QueryFirstOrDefault(Of Versao)("SELECT tipo_atualizacao, versao_disponivel_nova, url_pacote, uuid FROM versao WHERE tipo_atualizacao IS NOT NULL AND tipo_atualizacao <> '' LIMIT 1")
-            Return pendente
+            Return conn.QueryFirstOrDefault(Of Versao)("SELECT tipo_atualizacao, versao_disponivel_nova, url_pacote, uuid FROM versao WHERE tipo_atualizacao IS NOT NULL AND tipo_atualizacao <> '' LIMIT 1")
         End Using
     End Function
 
@@ -230,8 +228,7 @@ Public Class PainelDAL
         Using conn = AbrirConexao()
             ' Returns Nothing unless versao_atualizada is 1; LimparFlagVersaoAtualizada sets
             ' it to 0.
-            Dim pendente = conn.QueryFirstOrDefault(Of Versao)("SELECT versao_atualizada FROM versao WHERE versao_atualizada = 1 LIMIT 1")
-            Return pendente
+            Return conn.QueryFirstOrDefault(Of Versao)("SELECT versao_atualizada FROM versao WHERE versao_atualizada = 1 LIMIT 1")
         End Using
     End Function
 
@@ -271,8 +268,7 @@ Public Class PainelDAL
 
     Public Function ObterSerialKey() As List(Of ProdutoContratado)
         Using conn = AbrirConexao()
-            Dim resultado = conn.Query(Of ProdutoContratado)("SELECT serial_key, nome, status, situacao_contrato FROM produto_contratado", buffered:=True).ToList()
-            Return resultado
+            Return conn.Query(Of ProdutoContratado)("SELECT serial_key, nome, status, situacao_contrato FROM produto_contratado", buffered:=True).ToList()
         End Using
     End Function
 

@@ -24,7 +24,7 @@ Public Class ValidaAtualizacao
         Return gerenciador.AbreConexaoComBanco()
     End Function
 
-    Public Function dl() As Boolean
+    Public Function AtualizacaoEmAndamento() As Boolean
         Using connection = AbrirConexao()
             ' Only row id 1 is read; a missing row means no update is running, so the result
             ' is False.
