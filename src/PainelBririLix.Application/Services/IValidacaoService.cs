@@ -86,9 +86,9 @@ public interface IValidacaoService
     // ─── Seriais por produto ─────────────────────────────────────
     Task<List<ProdutoSerialDto>> ObterSeriaisAsync(CancellationToken ct = default);
     /// <summary>
-    /// Tuple members are capitalised here, unlike in the repository.
+    /// The repository's (Status, Instalado) under the names StatusProduto and ProdutoInstalado.
     /// </summary>
-    Task<(string StatusProduto, bool ProdutoBloqueado)> ObterStatusProdutoAsync(string nomeProduto, CancellationToken ct = default); 
+    Task<(string StatusProduto, bool ProdutoInstalado)> ObterStatusProdutoAsync(string nomeProduto, CancellationToken ct = default); 
     Task AtualizarStatusProdutoContratadoAsync(string serialKey, string nomeProduto, string status, CancellationToken ct = default);
 
     // ─── Favoritos ───────────────────────────────────────────────

@@ -241,7 +241,7 @@ public sealed class ValidacaoService : IValidacaoService
     public Task<List<ProdutoSerialDto>> ObterSeriaisAsync(CancellationToken ct = default)
         => _repo.ObterSeriaisAsync(ct);
 
-    public async Task<(string StatusProduto, bool ProdutoBloqueado)> ObterStatusProdutoAsync(string nomeProduto, CancellationToken ct = default)
+    public async Task<(string StatusProduto, bool ProdutoInstalado)> ObterStatusProdutoAsync(string nomeProduto, CancellationToken ct = default)
         => await _repo.ObterStatusProdutoAsync(nomeProduto, ct);
 
     public Task AtualizarStatusProdutoContratadoAsync(string serialKey, string nomeProduto, string status, CancellationToken ct = default)
