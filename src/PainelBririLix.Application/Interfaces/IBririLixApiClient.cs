@@ -3,7 +3,7 @@ using PainelBririLix.Application.DTOs;
 namespace PainelBririLix.Application.Interfaces;
 
 /// <summary>
-/// Calls to the licensing API take a pre-serialized JSON payload and return the raw ApiResponse, so
+/// Calls to the BririLix API take a pre-serialized JSON payload and return the raw ApiResponse, so
 /// building and parsing the body is left to the caller.
 /// </summary>
 public interface IBririLixApiClient

@@ -4,7 +4,7 @@ using PainelBririLix.Domain.Enums;
 namespace PainelBririLix.Application.Interfaces;
 
 /// <summary>
-/// Repositório do banco local SQLite (PainelHlb.db).
+/// Repositório do banco local SQLite (coff.dat).
 /// Responsabilidade: acesso direto ao banco local.
 /// </summary>
 public interface IPainelRepository

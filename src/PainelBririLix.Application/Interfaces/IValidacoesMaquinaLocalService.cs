@@ -1,7 +1,7 @@
 namespace PainelBririLix.Application.Interfaces;
 
 /// <summary>
-/// Alias interno do ILocalFileService para manter compatibilidade com o serviço extraído.
+/// Verificação da máquina local: se o banco de dados da connection string existe.
 /// </summary>
 public interface IValidacoesMaquinaLocalService
 {

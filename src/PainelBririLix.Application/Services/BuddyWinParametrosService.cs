@@ -22,11 +22,11 @@ public sealed class BuddyWinParametrosService : IBuddyWinParametrosService
         _logger     = logger;
     }
 
-    /// <summary>Ativa ou desativa um parâmetro no BuddyWin.ini.</summary>
+    /// <summary>Ativa ou desativa um parâmetro do BuddyWin em configuracao_painel.</summary>
     public Task GravarParametroAsync(BuddyWinParametro parametro, bool ativo, CancellationToken ct = default) =>
         _repository.GravarParametroAsync(parametro, ativo, ct);
 
-    /// <summary>Retorna o estado atual dos parâmetros do BuddyWin.ini.</summary>
+    /// <summary>Retorna o estado atual dos parâmetros do BuddyWin em configuracao_painel.</summary>
     public Task<ConfiguracaoBuddyWin> BuscarParametrosAsync(CancellationToken ct = default) =>
         _repository.BuscarParametrosAsync(ct);
 }

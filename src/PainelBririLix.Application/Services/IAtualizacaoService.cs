@@ -46,7 +46,7 @@ public interface IAtualizacaoService
         string diretorioExtracao,
         ConexaoDto? conexao);
 
-    /// <summary>Ponto de entrada único: lê BuddyWin.prm e executa BWClient com BKP/VACUUM conforme configurado.</summary>
+    /// <summary>Ponto de entrada único: executa o produto em modo silencioso, sem BKP/VACUUM quando pedido.</summary>
     Task ChamarBuddyWinSilenciosoAsync(
         string executavel,
         bool noBkp,

@@ -3,11 +3,11 @@ using PainelBririLix.Application.DTOs;
 namespace PainelBririLix.Application.Services;
 
 /// <summary>
-/// Manages connections, config.txt generation and the Portal RH INI pair.
+/// Manages connections, config.txt generation and the Portal RH config.txt pair.
 /// </summary>
 public interface IConexaoService
 {
-    // ─── CRUD de produtos ────────────────────────────────────
+    // ─── CRUD de conexões ────────────────────────────────────
     Task<List<ConexaoDto>> ListarAsync(CancellationToken ct = default);
     /// <summary>
     /// Returns an int id for the saved connection.
@@ -18,7 +18,7 @@ public interface IConexaoService
     // ─── config.txt ──────────────────────────────────────────
     Task GerarConfigTxtAsync(CancellationToken ct = default);
 
-    // ─── Portal RH (PAINELGLAN.ini) ──────────────────────────
+    // ─── Portal RH (Formularios\config.txt) ──────────────────────────
     (ConexaoPortalRHDto Origem, ConexaoPortalRHDto Destino) LerPortalRH();
 
     /// <summary>

@@ -10,7 +10,7 @@ namespace PainelBririLix.Application.Services;
 public interface ISincronizacaoService
 {
     /// <summary>
-    /// Sincroniza os dados do cliente com a API.
+    /// Carrega na sessão o cliente gravado no banco local.
     /// </summary>
     Task CarregarDadosAsync(CancellationToken ct = default);
 

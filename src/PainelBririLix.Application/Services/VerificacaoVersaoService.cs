@@ -5,7 +5,7 @@ using Microsoft.Extensions.Logging;
 namespace PainelBririLix.Application.Services;
 
 /// <summary>
-/// Complementa <see cref="IVersaoService"/> para o caso em que o UUID registrado
+/// Implementa <see cref="IVerificacaoVersaoService"/> para o caso em que o UUID registrado
 /// e a versão do banco diferem dos que estão em execução.
 /// </summary>
 public sealed class VerificacaoVersaoService : IVerificacaoVersaoService
