@@ -12,7 +12,7 @@ public interface ILocalFileService
     bool BancoDadosExiste();
     
     /// <summary>
-    /// Verifica se um banco de dados é válido.
+    /// Verifica se o banco de dados existe e devolve o caminho onde foi encontrado.
     /// </summary>
     (bool ExisteBanco, string CaminhoEncontrado) VerificarBancoDados();
     
