@@ -15,7 +15,7 @@ namespace PainelBririLix.UI.Wpf.Infrastructure;
 using Application = System.Windows.Application;
 
 /// <summary>
-/// Ponto de entrada WPF via DI — mesmo container do console.
+/// Ponto de entrada WPF via DI — o container montado em <see cref="Program"/>.
 /// O <see cref="Application"/> roda na thread STA principal do processo.
 /// </summary>
 public static class ApplicationHost
@@ -477,14 +477,14 @@ public static class ApplicationHost
         // Id 0 means the machine is not registered, so there is no row to record the version on.
         if (workstationId == 0) return;
 
-        var uuidStoredStored = await validacao.ObterVersaoUuidWorkstationAsync(workstationId);
+        var uuidArmazenado = await validacao.ObterVersaoUuidWorkstationAsync(workstationId);
 
         // The comparison ignores case, so a stored UUID that differs only in letter case does not
         // count as an update. A blank stored value marks the first registration.
-        if (string.Equals(uuidStoredStored, sessao.UUId, StringComparison.OrdinalIgnoreCase))
+        if (string.Equals(uuidArmazenado, sessao.UUId, StringComparison.OrdinalIgnoreCase))
             return;
 
-        var primeiroRegistro = string.IsNullOrWhiteSpace(uuidStoredStored);
+        var primeiroRegistro = string.IsNullOrWhiteSpace(uuidArmazenado);
 
         await validacao.AtualizarVersaoWorkstationAsync(workstationId, sessao.UUId, sessao.VersaoPainel, primeiroRegistro);
 
@@ -534,8 +534,6 @@ public static class ApplicationHost
 
     private static PainelPrincipalView CriarPainelWindow(IServiceProvider sp, Application app)
     {
-        var painelWindow = sp.GetRequiredService<PainelPrincipalView>();
-
-        return painelWindow;
+        return sp.GetRequiredService<PainelPrincipalView>();
     }
 }

@@ -18,12 +18,12 @@ public sealed class NavigationService : INavigationService
     {
         // The new window becomes MainWindow and is shown before the old one closes, so a main
         // window exists throughout the switch.
-        var atualViewOriginal = Application.Current.MainWindow;
-        var atualNovaView = _sp.GetRequiredService<TView>();
+        var viewAtual = Application.Current.MainWindow;
+        var novaView = _sp.GetRequiredService<TView>();
 
-        Application.Current.MainWindow = atualNovaView;
-        atualNovaView.Show();
+        Application.Current.MainWindow = novaView;
+        novaView.Show();
 
-        atualViewOriginal?.Close();
+        viewAtual?.Close();
     }
 }

@@ -5,7 +5,7 @@ using PainelBririLix.UI.Wpf.ViewModels.Painel;
 namespace PainelBririLix.UI.Wpf.ViewModels;
 
 /// <summary>
-/// Painel principal: cada comando Navegar… troca a seção exibida em <see cref="ConteudoAtual"/>,
+/// Painel principal: cada comando Navigar… troca a seção exibida em <see cref="ConteudoAtual"/>,
 /// cuja view vem do DataTemplate de PainelPrincipalView.
 /// </summary>
 public sealed partial class PainelPrincipalViewModel : ObservableObject
