@@ -26,7 +26,7 @@ Partial Class ConexaoDataBaseXtraForm
         Me.AdicionarSimpleButton = New DevExpress.XtraEditors.SimpleButton()
         Me.RemoverSimpleButton = New DevExpress.XtraEditors.SimpleButton()
         Me.SimpleButton1 = New DevExpress.XtraEditors.SimpleButton()
-        Me.SimpleButtonaAdiconaPortalRH = New DevExpress.XtraEditors.SimpleButton()
+        Me.SimpleButtonAdicionaPortalRH = New DevExpress.XtraEditors.SimpleButton()
         CType(Me.ConexaoGridControl, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.GridView1, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.PanelControl1, System.ComponentModel.ISupportInitialize).BeginInit()
@@ -88,24 +88,24 @@ Partial Class ConexaoDataBaseXtraForm
         Me.SimpleButton1.TabIndex = 19
         Me.SimpleButton1.Text = "Atualizar"
         '
-        'SimpleButtonaAdiconaPortalRH
+        'SimpleButtonAdicionaPortalRH
         '
-        Me.SimpleButtonaAdiconaPortalRH.ImageOptions.Image = CType(resources.GetObject("SimpleButton2.ImageOptions.Image"), System.Drawing.Image)
-        Me.SimpleButtonaAdiconaPortalRH.ImageOptions.Location = DevExpress.XtraEditors.ImageLocation.TopCenter
-        Me.SimpleButtonaAdiconaPortalRH.ImageOptions.SvgImageColorizationMode = DevExpress.Utils.SvgImageColorizationMode.Full
-        Me.SimpleButtonaAdiconaPortalRH.Location = New System.Drawing.Point(555, 228)
-        Me.SimpleButtonaAdiconaPortalRH.Margin = New System.Windows.Forms.Padding(3, 4, 3, 4)
-        Me.SimpleButtonaAdiconaPortalRH.Name = "SimpleButtonaAdiconaPortalRH"
-        Me.SimpleButtonaAdiconaPortalRH.Size = New System.Drawing.Size(72, 55)
-        Me.SimpleButtonaAdiconaPortalRH.TabIndex = 20
-        Me.SimpleButtonaAdiconaPortalRH.Text = "&Portal RH"
+        Me.SimpleButtonAdicionaPortalRH.ImageOptions.Image = CType(resources.GetObject("SimpleButtonAdicionaPortalRH.ImageOptions.Image"), System.Drawing.Image)
+        Me.SimpleButtonAdicionaPortalRH.ImageOptions.Location = DevExpress.XtraEditors.ImageLocation.TopCenter
+        Me.SimpleButtonAdicionaPortalRH.ImageOptions.SvgImageColorizationMode = DevExpress.Utils.SvgImageColorizationMode.Full
+        Me.SimpleButtonAdicionaPortalRH.Location = New System.Drawing.Point(555, 228)
+        Me.SimpleButtonAdicionaPortalRH.Margin = New System.Windows.Forms.Padding(3, 4, 3, 4)
+        Me.SimpleButtonAdicionaPortalRH.Name = "SimpleButtonAdicionaPortalRH"
+        Me.SimpleButtonAdicionaPortalRH.Size = New System.Drawing.Size(72, 55)
+        Me.SimpleButtonAdicionaPortalRH.TabIndex = 20
+        Me.SimpleButtonAdicionaPortalRH.Text = "&Portal RH"
         '
         'ConexaoDataBaseXtraForm
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(864, 285)
-        Me.Controls.Add(Me.SimpleButtonaAdiconaPortalRH)
+        Me.Controls.Add(Me.SimpleButtonAdicionaPortalRH)
         Me.Controls.Add(Me.SimpleButton1)
         Me.Controls.Add(Me.RemoverSimpleButton)
         Me.Controls.Add(Me.AdicionarSimpleButton)
@@ -130,5 +130,5 @@ Partial Class ConexaoDataBaseXtraForm
     Friend WithEvents AdicionarSimpleButton As DevExpress.XtraEditors.SimpleButton
     Friend WithEvents RemoverSimpleButton As DevExpress.XtraEditors.SimpleButton
     Friend WithEvents SimpleButton1 As DevExpress.XtraEditors.SimpleButton
-    Friend WithEvents SimpleButtonaAdiconaPortalRH As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents SimpleButtonAdicionaPortalRH As DevExpress.XtraEditors.SimpleButton
 End Class

@@ -25,7 +25,7 @@ Public Class ConexaoDataBaseXtraForm
         EstiloFormulario.EstiloAcento(AdicionarSimpleButton)
         EstiloFormulario.EstiloSecundario(RemoverSimpleButton)
         EstiloFormulario.EstiloSecundario(SimpleButton1)
-        EstiloFormulario.EstiloSecundario(SimpleButtonaAdiconaPortalRH)
+        EstiloFormulario.EstiloSecundario(SimpleButtonAdicionaPortalRH)
 
         ' Carrega os dados no grid
         CarregaDadosGrid()
@@ -124,10 +124,10 @@ Public Class ConexaoDataBaseXtraForm
 
         ' The button is hidden again on every reload. It is shown only for an active, installed
         ' GD-PORTALRH product.
-        SimpleButtonaAdiconaPortalRH.Visible = False
+        SimpleButtonAdicionaPortalRH.Visible = False
 
         If _appContext.Cliente.ProdutosContratados.Any(Function(p) p.codigoProduto = "GD-PORTALRH" And p.SituacaoProduto = "ATIVO" And p.Instalado <> 0) Then
-            SimpleButtonaAdiconaPortalRH.Visible = True
+            SimpleButtonAdicionaPortalRH.Visible = True
         End If
 
     End Sub
@@ -292,7 +292,7 @@ Public Class ConexaoDataBaseXtraForm
 
     End Sub
 
-    Private Sub SimpleButton2_Click(sender As Object, e As EventArgs) Handles SimpleButtonaAdiconaPortalRH.Click
+    Private Sub SimpleButtonAdicionaPortalRH_Click(sender As Object, e As EventArgs) Handles SimpleButtonAdicionaPortalRH.Click
 
         Dim AdicionarDBForm As New AdicionaDataBasePortalRHXtraForm()
 

@@ -243,7 +243,7 @@ Public Class FormulariosTests
                              End Sub
             Assert.Equal({"Matriz:contabil", "Filial:filial", "Portal-RH:folha"}, linhas())
             Assert.Equal("*******", grade.Rows(0).Cells("senha").Value)
-            Assert.True(Campo(Of SimpleButton)(form, "SimpleButtonaAdiconaPortalRH").Visible)
+            Assert.True(Campo(Of SimpleButton)(form, "SimpleButtonAdicionaPortalRH").Visible)
 
             ' Atualizar: a linha escolhida abre o formulário de banco com os seus dados; o OK grava
             ' a conexão alterada no lugar da antiga.
