@@ -43,7 +43,7 @@ Partial Class AdicionaDataBasePortalRHXtraForm
         Me.TextEditSenhaOrigem = New DevExpress.XtraEditors.TextEdit()
         Me.ComboBoxEditBancoOrigem = New DevExpress.XtraEditors.ComboBoxEdit()
         Me.LabelControl1 = New DevExpress.XtraEditors.LabelControl()
-        Me.TextEditPortalOrigem = New DevExpress.XtraEditors.TextEdit()
+        Me.TextEditPortaOrigem = New DevExpress.XtraEditors.TextEdit()
         Me.LabelControl7 = New DevExpress.XtraEditors.LabelControl()
         Me.TextEditServidorOrigem = New DevExpress.XtraEditors.TextEdit()
         Me.LabelControl8 = New DevExpress.XtraEditors.LabelControl()
@@ -66,7 +66,7 @@ Partial Class AdicionaDataBasePortalRHXtraForm
         Me.PanelControl1.SuspendLayout()
         CType(Me.TextEditSenhaOrigem.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.ComboBoxEditBancoOrigem.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
-        CType(Me.TextEditPortalOrigem.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.TextEditPortaOrigem.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.TextEditServidorOrigem.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.TextEditusuarioOrigem.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.PanelControl3, System.ComponentModel.ISupportInitialize).BeginInit()
@@ -258,7 +258,7 @@ Partial Class AdicionaDataBasePortalRHXtraForm
         Me.PanelControl1.Controls.Add(Me.TextEditSenhaOrigem)
         Me.PanelControl1.Controls.Add(Me.ComboBoxEditBancoOrigem)
         Me.PanelControl1.Controls.Add(Me.LabelControl1)
-        Me.PanelControl1.Controls.Add(Me.TextEditPortalOrigem)
+        Me.PanelControl1.Controls.Add(Me.TextEditPortaOrigem)
         Me.PanelControl1.Controls.Add(Me.LabelControl7)
         Me.PanelControl1.Controls.Add(Me.TextEditServidorOrigem)
         Me.PanelControl1.Controls.Add(Me.LabelControl8)
@@ -308,15 +308,15 @@ Partial Class AdicionaDataBasePortalRHXtraForm
         Me.LabelControl1.TabIndex = 12
         Me.LabelControl1.Text = "Banco"
         '
-        'TextEditPortalOrigem
+        'TextEditPortaOrigem
         '
-        Me.TextEditPortalOrigem.EditValue = ""
-        Me.TextEditPortalOrigem.Location = New System.Drawing.Point(166, 23)
-        Me.TextEditPortalOrigem.Margin = New System.Windows.Forms.Padding(2)
-        Me.TextEditPortalOrigem.Name = "TextEditPortalOrigem"
-        Me.TextEditPortalOrigem.Properties.MaxLength = 10
-        Me.TextEditPortalOrigem.Size = New System.Drawing.Size(64, 20)
-        Me.TextEditPortalOrigem.TabIndex = 2
+        Me.TextEditPortaOrigem.EditValue = ""
+        Me.TextEditPortaOrigem.Location = New System.Drawing.Point(166, 23)
+        Me.TextEditPortaOrigem.Margin = New System.Windows.Forms.Padding(2)
+        Me.TextEditPortaOrigem.Name = "TextEditPortaOrigem"
+        Me.TextEditPortaOrigem.Properties.MaxLength = 10
+        Me.TextEditPortaOrigem.Size = New System.Drawing.Size(64, 20)
+        Me.TextEditPortaOrigem.TabIndex = 2
         '
         'LabelControl7
         '
@@ -422,7 +422,7 @@ Partial Class AdicionaDataBasePortalRHXtraForm
         Me.PanelControl1.PerformLayout()
         CType(Me.TextEditSenhaOrigem.Properties, System.ComponentModel.ISupportInitialize).EndInit()
         CType(Me.ComboBoxEditBancoOrigem.Properties, System.ComponentModel.ISupportInitialize).EndInit()
-        CType(Me.TextEditPortalOrigem.Properties, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.TextEditPortaOrigem.Properties, System.ComponentModel.ISupportInitialize).EndInit()
         CType(Me.TextEditServidorOrigem.Properties, System.ComponentModel.ISupportInitialize).EndInit()
         CType(Me.TextEditusuarioOrigem.Properties, System.ComponentModel.ISupportInitialize).EndInit()
         CType(Me.PanelControl3, System.ComponentModel.ISupportInitialize).EndInit()
@@ -450,7 +450,7 @@ Partial Class AdicionaDataBasePortalRHXtraForm
     Friend WithEvents TextEditSenhaOrigem As DevExpress.XtraEditors.TextEdit
     Friend WithEvents ComboBoxEditBancoOrigem As DevExpress.XtraEditors.ComboBoxEdit
     Friend WithEvents LabelControl1 As DevExpress.XtraEditors.LabelControl
-    Friend WithEvents TextEditPortalOrigem As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents TextEditPortaOrigem As DevExpress.XtraEditors.TextEdit
     Friend WithEvents LabelControl7 As DevExpress.XtraEditors.LabelControl
     Friend WithEvents TextEditServidorOrigem As DevExpress.XtraEditors.TextEdit
     Friend WithEvents LabelControl8 As DevExpress.XtraEditors.LabelControl

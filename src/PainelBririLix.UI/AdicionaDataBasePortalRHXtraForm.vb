@@ -5,10 +5,10 @@ Imports PainelBririLix.DAL
 
 Public Class AdicionaDataBasePortalRHXtraForm
 
-    ' 1. GDContext (padrão do projeto)
+    ' GDContext (padrão do projeto)
     Private ReadOnly _appContext As GDContext
 
-    ' 2. Propriedades
+    ' Propriedades
     Public Property NovaConexao As ModeloConexao
 
     Property Conexao As Conexao
@@ -57,7 +57,7 @@ Public Class AdicionaDataBasePortalRHXtraForm
         TextEditServidorOrigem.Text = conexaoPortalRH.servidorOrigem
         TextEditusuarioOrigem.Text = conexaoPortalRH.usuarioOrigem
         TextEditSenhaOrigem.Text = conexaoPortalRH.senhaOrigem
-        TextEditPortalOrigem.Text = conexaoPortalRH.portaOrigem
+        TextEditPortaOrigem.Text = conexaoPortalRH.portaOrigem
 
         ComboBoxEditBancoDestino.Text = conexaoPortalRH.bancoDadosDestino
         TextEditServidorDestino.Text = conexaoPortalRH.servidorDestino
@@ -68,7 +68,7 @@ Public Class AdicionaDataBasePortalRHXtraForm
     End Sub
 
     Private Sub SimpleButton1_Click(sender As Object, e As EventArgs) Handles SimpleButton1.Click
-        TesteDataBase.TesteBanco(ComboBoxEditBancoOrigem, TextEditServidorOrigem.Text, TextEditusuarioOrigem.Text, TextEditSenhaOrigem.Text, TextEditPortalOrigem.Text)
+        TesteDataBase.TesteBanco(ComboBoxEditBancoOrigem, TextEditServidorOrigem.Text, TextEditusuarioOrigem.Text, TextEditSenhaOrigem.Text, TextEditPortaOrigem.Text)
 
     End Sub
 
@@ -79,7 +79,7 @@ Public Class AdicionaDataBasePortalRHXtraForm
     Private Sub okSimpleButton_Click(sender As Object, e As EventArgs) Handles okSimpleButton.Click
         Dim conexaoRH = New ModeloConexaoPortalRH With {
             .servidorOrigem = TextEditServidorOrigem.Text,
-            .portaOrigem = TextEditPortalOrigem.Text,
+            .portaOrigem = TextEditPortaOrigem.Text,
             .usuarioOrigem = TextEditusuarioOrigem.Text,
             .senhaOrigem = TextEditSenhaOrigem.Text,
             .bancoDadosOrigem = ComboBoxEditBancoOrigem.Text,

@@ -307,7 +307,7 @@ Public Class FormulariosTests
     Public Sub PortalRHGravaOrigemEDestinoNosDoisConfigDosFormularios()
         EscreverConfigPortalRH()
         Using form = Mostrar(New AdicionaDataBasePortalRHXtraForm())
-            Assert.Equal({"srv1", "5433", "u1", "folha", "srv2", "portal"}, {"TextEditServidorOrigem", "TextEditPortalOrigem", "TextEditusuarioOrigem", "ComboBoxEditBancoOrigem", "TextEditServidorDestino", "ComboBoxEditBancoDestino"}.Select(Function(n) Campo(Of Control)(form, n).Text))
+            Assert.Equal({"srv1", "5433", "u1", "folha", "srv2", "portal"}, {"TextEditServidorOrigem", "TextEditPortaOrigem", "TextEditusuarioOrigem", "ComboBoxEditBancoOrigem", "TextEditServidorDestino", "ComboBoxEditBancoDestino"}.Select(Function(n) Campo(Of Control)(form, n).Text))
             Preencher(form, "TextEditServidorDestino", "srv3", "TextEditSenhaDestino", "s3")
             Campo(Of ComboBoxEdit)(form, "ComboBoxEditTipoConexao").SelectedIndex = 0
             Clicar(form, "okSimpleButton")
