@@ -92,7 +92,7 @@ Public Class AdicionaDataBaseForm
 
             ' A connection type must be selected. Otherwise TryCast yields Nothing and reading
             ' Value fails.
-            Dim Modelo As New ModeloConexao With {
+            NovaConexao = New ModeloConexao With {
                 .tipoConexao = selectItem.Value,
                 .descricao = DescricaoTextEdit.Text,
                 .servidor = ServidorTextEdit.Text,
@@ -105,7 +105,6 @@ Public Class AdicionaDataBaseForm
                     }
                 }
             }
-            NovaConexao = Modelo
             Dim conexao As New Conexao
             conexao.GravaConexao(NovaConexao)
 

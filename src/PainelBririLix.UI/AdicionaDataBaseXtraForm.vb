@@ -24,7 +24,7 @@ Public Class AdicionaDataBaseXtraForm
     Dim GeraConfg As New GeraConfg
     Dim TesteANSI As New TestarDriverANSI
 
-    Private Sub AdicionaDataBaseForm_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub AdicionaDataBaseXtraForm_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
         'Aplicar o estilo do formulário e dos botões
         EstiloFormulario.AplicarEstiloModerno(Me, False)
@@ -78,14 +78,14 @@ Public Class AdicionaDataBaseXtraForm
     Private Sub okSimpleButton_Click(sender As Object, e As EventArgs) Handles okSimpleButton.Click
 
         'Realiza a validação dos campos do formulário usando validationProvider.
-        Dim isValid0 As Boolean = validationProvider.Validate(DescricaoTextEdit)
-        Dim isValid1 As Boolean = validationProvider.Validate(ServidorTextEdit)
-        Dim isValid2 As Boolean = validationProvider.Validate(PortaTextEdit)
-        Dim isValid6 As Boolean = validationProvider.Validate(BancoDadosComboBoxEdit)
+        Dim descricaoValida As Boolean = validationProvider.Validate(DescricaoTextEdit)
+        Dim servidorValido As Boolean = validationProvider.Validate(ServidorTextEdit)
+        Dim portaValida As Boolean = validationProvider.Validate(PortaTextEdit)
+        Dim bancoDadosValido As Boolean = validationProvider.Validate(BancoDadosComboBoxEdit)
 
         ' All four Validate calls run first, so every blank field is marked, not just the first
         ' one.
-        If isValid0 AndAlso isValid1 AndAlso isValid2 AndAlso isValid6 Then
+        If descricaoValida AndAlso servidorValido AndAlso portaValida AndAlso bancoDadosValido Then
 
             'Verifica se existe um NovaConexao que já foi gravado no banco
             If NovaConexao.Id > 0 Then
