@@ -23,7 +23,7 @@ Public Class AtualizarProdutosXtraForm
         ' Add any initialization after the InitializeComponent() call.
         Me.produtos = produtos
         atualizacao = New Global.PainelBririlix.BLL.Atualizacao()
-        AddHandler atualizacao.ProgressoAtualizado, AddressOf produtoService_ProgressoAtualizado
+        AddHandler atualizacao.ProgressoAtualizado, AddressOf atualizacao_ProgressoAtualizado
 
         FlowLayoutPanel1.AutoScroll = True
         ' Dock is None so that the Width, Height and Location set by hand take effect.
@@ -134,7 +134,7 @@ Public Class AtualizarProdutosXtraForm
     Private Sub PreencherComboBox()
 
         ' Obtendo os bancos disponíveis
-        Dim bancos As List(Of ModeloConexao) = ObterProdutosDoBanco()
+        Dim bancos As List(Of ModeloConexao) = ObterBancos()
 
         ' Preenchendo a ComboBox
         For Each banco As ModeloConexao In bancos
@@ -142,7 +142,7 @@ Public Class AtualizarProdutosXtraForm
         Next
     End Sub
 
-    Private Function ObterProdutosDoBanco() As List(Of ModeloConexao)
+    Private Function ObterBancos() As List(Of ModeloConexao)
 
         ' Inicializando lista
         Dim bancos As New List(Of ModeloConexao)()
@@ -206,11 +206,11 @@ Public Class AtualizarProdutosXtraForm
         End If
     End Sub
 
-    Private Sub produtoService_ProgressoAtualizado(nomeProduto As String, progresso As Integer, processo As String) Handles atualizacao.ProgressoAtualizado
+    Private Sub atualizacao_ProgressoAtualizado(nomeProduto As String, progresso As Integer, processo As String) Handles atualizacao.ProgressoAtualizado
         ' Garante que a atualização da UI ocorra na thread principal
         If Me.InvokeRequired Then
             ' Invoke is synchronous: the worker waits until the screen is updated.
-            Me.Invoke(New Action(Of String, Integer, String)(AddressOf produtoService_ProgressoAtualizado), nomeProduto, progresso, processo)
+            Me.Invoke(New Action(Of String, Integer, String)(AddressOf atualizacao_ProgressoAtualizado), nomeProduto, progresso, processo)
         Else
             ' Atualiza a barra de progresso do produto correspondente
             AtualizaStatusEmTela(nomeProduto, progresso, processo)
@@ -323,7 +323,6 @@ Public Class AtualizarProdutosXtraForm
                 End Try
             End If
         Next
-        Dim todosMarcados As Boolean = produtos.Any(Function(produto) produto.CheckBox.Checked)
     End Function
 
     Private Async Sub IniciarAtualizacaoSimpleButton_Click(sender As Object, e As EventArgs) Handles IniciarAtualizacaoSimpleButton.Click
