@@ -102,26 +102,26 @@ Public Class AtualizacaoDisponivelForm
         ' An offset of 17 centres the 34 px buttons in the 68 px footer (17 + 34 + 17).
         Dim yBtn As Integer = yRod + 17
 
-        Dim btnSub As New SimpleButton() With {
+        Dim btnAtualizar As New SimpleButton() With {
             .Text = "Atualizar agora",
             .Size = New Size(BTN_W, BTN_H),
             .Location = New Point(FORM_W - BTN_W - PAD, yBtn),
             .Cursor = Cursors.Hand
         }
-        EstiloFormulario.EstiloAcento(btnSub)
-        AddHandler btnSub.Click, AddressOf BtnAtualizar_Click
-        Me.Controls.Add(btnSub)
+        EstiloFormulario.EstiloAcento(btnAtualizar)
+        AddHandler btnAtualizar.Click, AddressOf BtnAtualizar_Click
+        Me.Controls.Add(btnAtualizar)
 
         If Not _ehObrigatoria Then
-            Dim btnPos As New SimpleButton() With {
+            Dim btnAdiar As New SimpleButton() With {
                 .Text = "Adiar",
                 .Size = New Size(BTN_W, BTN_H),
                 .Location = New Point(FORM_W - (BTN_W * 2) - PAD - 8, yBtn),
                 .Cursor = Cursors.Hand
             }
-            EstiloFormulario.EstiloSecundario(btnPos)
-            AddHandler btnPos.Click, Sub(s, ev) Me.Close()
-            Me.Controls.Add(btnPos)
+            EstiloFormulario.EstiloSecundario(btnAdiar)
+            AddHandler btnAdiar.Click, Sub(s, ev) Me.Close()
+            Me.Controls.Add(btnAdiar)
         End If
     End Sub
 #End Region

@@ -53,16 +53,16 @@ Public Class LoginXtraForm
         ' In reset mode the first field holds the CNPJ/CPF, sent without '.', '-' or '/', e.g.
         ' "12.345.678/0001-90" becomes "12345678000190".
         If resetSenha Then
-            Dim resetSenha = Validacoes.ResetarSenha(
+            Dim resultadoReset = Validacoes.ResetarSenha(
                 EmailTextEdit.Text.Replace(".", "").Replace("-", "").Replace("/", ""),
                 SenhaTextEdit.Text)
 
             ' Only a successful reset returns to login mode; the message is shown either way.
-            If resetSenha.Sucesso Then
+            If resultadoReset.Sucesso Then
                 ReorganizaLayoutLogin()
             End If
 
-            GDMessageBox.Show(resetSenha.Mensagem, "Painel BririLix",
+            GDMessageBox.Show(resultadoReset.Mensagem, "Painel BririLix",
                 MessageBoxButtons.OK, MessageBoxIcon.Information)
 
             Exit Sub
