@@ -11,5 +11,5 @@ public interface INavigationService
     /// TView must be registered in the container. The resolved window replaces the current main
     /// window, which is then closed.
     /// </summary>
-    void NavigarPara<TView>() where TView : Window;
+    void NavegarPara<TView>() where TView : Window;
 }

@@ -14,7 +14,7 @@ public sealed class NavigationService : INavigationService
 
     public NavigationService(IServiceProvider sp) => _sp = sp;
 
-    public void NavigarPara<TView>() where TView : Window
+    public void NavegarPara<TView>() where TView : Window
     {
         // The new window becomes MainWindow and is shown before the old one closes, so a main
         // window exists throughout the switch.

@@ -5,7 +5,7 @@ using PainelBririLix.UI.Wpf.ViewModels.Painel;
 namespace PainelBririLix.UI.Wpf.ViewModels;
 
 /// <summary>
-/// Painel principal: cada comando Navigar… troca a seção exibida em <see cref="ConteudoAtual"/>,
+/// Painel principal: cada comando Navegar… troca a seção exibida em <see cref="ConteudoAtual"/>,
 /// cuja view vem do DataTemplate de PainelPrincipalView.
 /// </summary>
 public sealed partial class PainelPrincipalViewModel : ObservableObject
@@ -35,19 +35,19 @@ public sealed partial class PainelPrincipalViewModel : ObservableObject
     /// </summary>
     public Task InicializarAsync()
     {
-        NavigarClienteInfo();
+        NavegarClienteInfo();
         return Task.CompletedTask;
     }
 
     [RelayCommand]
-    private void NavigarClienteInfo() => ConteudoAtual = _clienteInfo;
+    private void NavegarClienteInfo() => ConteudoAtual = _clienteInfo;
 
     [RelayCommand]
-    private void NavigarProdutos() => ConteudoAtual = _produtos;
+    private void NavegarProdutos() => ConteudoAtual = _produtos;
 
     [RelayCommand]
-    private void NavigarWorkstations() => ConteudoAtual = _workstations;
+    private void NavegarWorkstations() => ConteudoAtual = _workstations;
 
     [RelayCommand]
-    private void NavigarAvisos() => ConteudoAtual = _avisos;
+    private void NavegarAvisos() => ConteudoAtual = _avisos;
 }

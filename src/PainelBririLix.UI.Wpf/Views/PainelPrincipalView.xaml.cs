@@ -22,10 +22,10 @@ public partial class PainelPrincipalView
 
         // Each accordion item runs its navigation command on selection; the commands receive no
         // parameter.
-        NavCliente.Selected     += (_, _) => vm.NavigarClienteInfoCommand.Execute(null);
-        NavProdutos.Selected    += (_, _) => vm.NavigarProdutosCommand.Execute(null);
-        NavWorkstations.Selected+= (_, _) => vm.NavigarWorkstationsCommand.Execute(null);
-        NavAvisos.Selected      += (_, _) => vm.NavigarAvisosCommand.Execute(null);
+        NavCliente.Selected     += (_, _) => vm.NavegarClienteInfoCommand.Execute(null);
+        NavProdutos.Selected    += (_, _) => vm.NavegarProdutosCommand.Execute(null);
+        NavWorkstations.Selected+= (_, _) => vm.NavegarWorkstationsCommand.Execute(null);
+        NavAvisos.Selected      += (_, _) => vm.NavegarAvisosCommand.Execute(null);
     }
 
     /// <summary>
